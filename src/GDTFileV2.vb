@@ -1,0 +1,353 @@
+Imports CaltaRio.de.lorbevik.www
+Imports System.IO
+
+''' <summary>
+''' Repräsentiert eine GDT-Datei.
+''' <para>Bietet die Funktion writeToFile() zum Schreiben.</para>
+''' </summary>
+Public Class GDTFileV2
+    Inherits GDTFile
+
+    Private GDTrecords As New List(Of GDTRecord)
+
+    ''' <summary>
+    ''' Set only by the constructor that takes an output file name. Reading uses fileEncoding
+    ''' instead.
+    ''' </summary>
+    Private encodingToUse As System.Text.Encoding = Nothing
+
+
+    ''' <summary>
+    ''' Erzeugt aus einer Liste von GDTRecords ein neues GDTFileV2-Objekt,
+    ''' dass noch nicht in eine Datei geschrieben wurde.
+    ''' <para>Die Datei kann durch Aufruf der Funktion "writeToFile()" geschrieben werden.</para>
+    ''' </summary>
+    ''' <param name="outputFileName">Datei, die später geschrieben wird.</param>
+    ''' <param name="GDTrecords">Die zu kopierenden Satzarten.</param>
+    Public Sub New(outputFileName As String, ByRef GDTrecords As List(Of GDTRecord))
+        MyBase.New(outputFileName)
+        ' The caller's list itself is stored, not a copy. writeToFile changes the 8100 record in
+        ' that same list.
+        Me.GDTrecords = GDTrecords
+        encodingToUse = Globals.getEncodingForGdtCharsetName(My.Settings.GdtCharset)
+    End Sub
+
+
+    Public Sub New(ByRef fs As System.IO.FileStream, defaultEncodingCharsetName As String)
+        MyBase.New(fs, defaultEncodingCharsetName)
+
+        fs.Position = 0
+
+        Dim fileEncoding As System.Text.Encoding = Nothing
+        ' Charset field 9206 is read before the records, and the stream is then rewound, so that
+        ' the reader below decodes with the file's own charset.
+        Dim fileCharsetCode As String = getSingleFieldContentsFromFile(fs, "9206")
+        ' The file's charset applies unless IgnoreFileCharset is set or field 9206 is absent; in
+        ' those cases defaultEncodingCharsetName is used. A code that fails the pattern is refused
+        ' with GDTUserException.
+        If Not My.Settings.IgnoreFileCharset And fileCharsetCode IsNot Nothing Then
+            ' Zeichensatzzuordnung bestimmen.
+            ' Wenn unbekannt, dann Error.
+            If System.Text.RegularExpressions.Regex.IsMatch(fileCharsetCode, "^1|2|3$") Then
+                fileEncoding = Globals.getEncodingForGdtCharset(Integer.Parse(fileCharsetCode))
+            Else
+                Throw New GDTUserException("Unbekannter Zeichensatzcode """ & fileCharsetCode & """.")
+            End If
+        Else
+            ' Den Default-Encoding nehmen.
+            fileEncoding = Globals.getEncodingForGdtCharsetName(defaultEncodingCharsetName)
+        End If
+
+        ' Records in eine Liste einlesen, ohne den Inhalt zu interpretieren.
+
+        fs.Position = 0
+
+        Dim StrR As StreamReader = Nothing
+        Dim records As List(Of GDTRecord) = Nothing
+        Try
+
+            ' Dann: Record-Liste daraus erstellen. Dazu muss der korrekte Zeichensatz eingestellt 
+            ' sein, damit Streamposition funktioniert!
+            StrR = New System.IO.StreamReader(fs, fileEncoding)
+
+            records = New List(Of GDTRecord)
+            While StrR.Peek() <> -1
+
+                ' GDT-Zeile einlesen.
+                Dim oneRecord As GDTRecord = GDTRecord.parseFrom(StrR)
+
+                records.Add(oneRecord)
+            End While
+
+            ' Closing the reader also closes fs. Because fs is ByRef, the caller's variable is
+            ' Nothing afterwards.
+            StrR.Close()
+            StrR = Nothing
+            fs = Nothing
+        Catch ex As Exception
+
+            ' Errors are not rethrown. Interpretation goes on with the records read so far, or
+            ' with Nothing if the reader could not be created; fs is closed in either case.
+            If StrR IsNot Nothing Then
+                StrR.Close()
+                StrR = Nothing
+                fs = Nothing
+            Else
+                If fs IsNot Nothing Then
+                    fs.Close()
+                    fs = Nothing
+                End If
+            End If
+
+        End Try
+
+
+        '--
+        ' Schritt 2: Interpretieren.
+        Dim myFieldParameters As GDTFileParsingParameters = New GDTFileParsingParameters(records, fileEncoding)
+
+        ' Satzarten finden
+        Dim nextRecord As GDTRecord = myFieldParameters.getNextRecord()
+        ' If no record comes back, nextRecord is Nothing and this line throws
+        ' NullReferenceException rather than GDTUserException.
+        Dim field8000Code As String = nextRecord.fieldCode
+        Dim field8000Contents As String = nextRecord.contents
+
+        ' The first record must be 8000. Its contents must be 6302 unless
+        ' ExplicitRequestNotRequired is set.
+        If String.Compare(field8000Code, "8000") <> 0 Then
+            Throw New GDTUserException("Initial field code is """ & field8000Code & """ instead of ""8000"".")
+        End If
+
+        If String.Compare(field8000Contents, "6302") <> 0 And Not My.Settings.ExplicitRequestNotRequired Then
+            Throw New GDTUserException("Satzart """ & field8000Contents & """ gefunden, nur Satzart 6302 ist implementiert.")
+        End If
+
+        ' Satzlänge. Ignorieren.
+
+        nextRecord = myFieldParameters.getNextRecord()
+        Dim field8100Code As String = nextRecord.fieldCode
+        Dim field8100Contents As String = nextRecord.contents
+
+        ' The second record must be 8100; the header order is fixed.
+        If String.Compare(field8100Code, "8100") <> 0 Then
+            Throw New GDTUserException("Keine Satzlänge 8100 gefunden.")
+        End If
+
+        Try
+            ' Integer.Parse refuses empty, non-numeric or out-of-range text, and such a file is
+            ' rejected.
+            Dim lengthOfSatzart As Integer = Integer.Parse(field8100Contents)
+        Catch ex As Exception
+            Throw New GDTUserException("Satzlänge """ & field8100Contents & """ ist keine gültige Angabe.")
+        End Try
+
+        ' Restliche Daten laden
+        Me.GDTrecords = New List(Of GDTRecord)
+
+        ' Only records after 8000 and 8100 are kept. A GDTFileV2 read from disk therefore holds no
+        ' 8100 record, and writeToFile on it throws.
+        nextRecord = myFieldParameters.getNextRecord()
+        While (nextRecord IsNot Nothing)
+            Me.GDTrecords.Add(nextRecord)
+            nextRecord = myFieldParameters.getNextRecord()
+        End While
+
+
+    End Sub
+
+    Public Overrides Function getMajorVersionNumber() As Integer
+        Return 1
+    End Function
+
+    ''' <summary>
+    ''' Splits at the first space: "12345 Bad Tölz" gives "12345" and "Bad Tölz". Returns False when
+    ''' there is no space, a leading space or nothing after it.
+    ''' </summary>
+    Private Function seperatePlzFromOrt(input As String, ByRef outputPlz As String, ByRef outputOrt As String) As Boolean
+
+        ' Nach dem ersten Leerzeichen aufteilen.
+        If input Is Nothing Then
+            Return False
+        End If
+
+        Dim i As Integer = input.IndexOf(" "c)
+        If i < 1 OrElse input.Length < i + 2 Then
+            Return False
+        End If
+
+        outputPlz = input.Substring(0, i)
+        outputOrt = input.Substring(i + 1)
+        Return True
+    End Function
+
+    Public Overrides Function getFieldValue(fieldtype As GdtFieldType) As String
+
+        ' Field 3110: "1" gives Herr and "2" gives Frau; anything else, or nothing, gives Nothing.
+        If (fieldtype = GdtFieldType.Anrede) Then
+            ' Falls das Geschlechts-Feld nicht existiert, null ausgeben. 
+            ' Falls es existiert, den Text Herr oder Frau zurückgeben.
+            Dim temp As String = getGdtRecordValue("3110")
+            If (String.IsNullOrEmpty(temp)) Then
+                Return Nothing
+            ElseIf (temp.Equals("1")) Then
+                Return "Herr"
+
+            ElseIf (temp.Equals("2")) Then
+                Return "Frau"
+            Else
+                Return Nothing
+            End If
+
+        ElseIf (fieldtype = GdtFieldType.Vorname) Then
+            Return getGdtRecordValue("3102")
+
+        ElseIf (fieldtype = GdtFieldType.Namenzusatz) Then
+            Return getGdtRecordValue("3100")
+
+        ElseIf (fieldtype = GdtFieldType.Nachname) Then
+            Return getGdtRecordValue("3101")
+
+        ElseIf (fieldtype = GdtFieldType.Geburtsdatum) Then
+            ' Feld "3103"
+            ' Format: ttmmjjjj, immer 8 Stellen.
+            Try
+                ' Reads ddmmyyyy from the first eight characters and drops leading zeros:
+                ' "05031980" gives "5.3.1980". Non-numeric parts yield Nothing, and there is no
+                ' calendar check.
+                Dim tmp As String = getGdtRecordValue("3103")
+                If tmp Is Nothing Then Return Nothing
+                If tmp.Length < 8 Then Return Nothing
+
+                Dim day As Integer = CInt(tmp.Substring(0, 2))
+                Dim month As Integer = CInt(tmp.Substring(2, 2))
+                Dim year As Integer = CInt(tmp.Substring(4, 4))
+
+                Return day & "." & month & "." & year
+
+            Catch ex As Exception
+                Return Nothing
+            End Try
+
+        ElseIf (fieldtype = GdtFieldType.Strasse) Then
+            Return getGdtRecordValue("3107")
+
+        ElseIf fieldtype = GdtFieldType.PLZ Or fieldtype = GdtFieldType.Ort Then
+            Dim outputPLZ As String = Nothing
+            Dim outputOrt As String = Nothing
+            ' PLZ and Ort share field 3106 and parse it again on each call.
+            If Not seperatePlzFromOrt(getGdtRecordValue("3106"), outputPLZ, outputOrt) Then
+                Return Nothing
+            End If
+
+            If (fieldtype = GdtFieldType.PLZ) Then
+                Return outputPLZ
+            ElseIf (fieldtype = GdtFieldType.Ort) Then
+                Return outputOrt
+            End If
+
+        ElseIf (fieldtype = GdtFieldType.Telefon) Then
+            ' Phone and e-mail are not read from GDT files. Telefon returns Nothing here, and
+            ' EMail falls to the Else branch.
+            Return Nothing
+        Else
+            Return Nothing
+        End If
+
+    End Function
+
+
+    Public Overrides Function enthaeltTerminanfrage() As Boolean
+
+        ' Satzart hatte den Wert "6302" für "Anforderung Patientendaten (Terminvereinbarung)", 
+        ' der beim Einlesen schon verifiziert worden ist. 
+        ' Extra-Behandlung ist deswegen nicht notwendig.
+        Return True
+    End Function
+
+    Public Function getGdtRecord(fieldCode As String) As GDTRecord
+
+        For Each nextRecord As GDTRecord In GDTrecords
+            If (nextRecord.fieldCode.Equals(fieldCode)) Then
+                Return nextRecord
+            End If
+        Next
+
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' Exact, case-sensitive match; the first of any duplicate codes wins.
+    ''' </summary>
+    Public Function getGdtRecordValue(fieldCode As String) As String
+
+        For Each nextRecord As GDTRecord In GDTrecords
+            If (nextRecord.fieldCode.Equals(fieldCode)) Then
+                Return nextRecord.contents
+            End If
+        Next
+
+        Return Nothing
+    End Function
+
+
+    Public Sub writeToFile()
+
+        ' Zeichenanzahl in der Datei zählen, in Record 8100 speichern, und los geht's
+        ' Vorher checken, daß es einen 8100-Record gibt!
+
+        Dim lengthField8100 As GDTRecord = Nothing
+        Dim fileSizeInChars As Long = 0
+
+        ' Exactly one 8100 record is required. None or two throw before any file is opened.
+        For Each currentRecord As GDTRecord In GDTrecords
+            If currentRecord.fieldCode.Equals("8100") Then
+                If lengthField8100 IsNot Nothing Then
+                    Throw New Exception("Doppeltes Feld mit Code 8100.")
+                Else
+                    lengthField8100 = currentRecord
+                End If
+            End If
+
+            ' Assumes 7 characters per line besides the contents, plus a two-character line break,
+            ' counted in characters rather than bytes. writeToStream must match this layout.
+            fileSizeInChars += 7
+            If Not currentRecord.contents Is Nothing Then
+                fileSizeInChars += currentRecord.contents.Length
+            End If
+            fileSizeInChars += 2 ' Zeilenumbruch.
+        Next
+        If lengthField8100 Is Nothing Then
+            Throw New Exception("Kein Record mit Code 8100 gefunden.")
+        End If
+
+        ' In die Längenangabe muss die Längenangabe auch umfaßt sein. Bei 230+4 = 234 Zeichen geht es von 995 auf 1000-er-Anzahl über!
+        Dim tmpS As String = fileSizeInChars.ToString("00000")
+        Dim tmpIfLengthincludingLengthOfLengthItself As Integer = fileSizeInChars + tmpS.Length
+        ' Raises the count until it and the count plus the field width have equal digit counts.
+        ' For example, 995 gives 1000, so the count climbs to 1000 and "01005" is stored.
+        While (tmpIfLengthincludingLengthOfLengthItself.ToString().Length > fileSizeInChars.ToString().Length)
+
+            fileSizeInChars = fileSizeInChars + 1
+            ' Neu berechnen:
+            tmpS = fileSizeInChars.ToString("00000")
+            tmpIfLengthincludingLengthOfLengthItself = fileSizeInChars + tmpS.Length
+        End While
+
+        lengthField8100.contents = tmpIfLengthincludingLengthOfLengthItself.ToString("00000")
+
+        ' CreateNew throws IOException if the file already exists, so an existing file is never
+        ' overwritten.
+        Dim fsOut As System.IO.FileStream = System.IO.File.Open(outputFileName, System.IO.FileMode.CreateNew, IO.FileAccess.Write)
+        Dim StrW As StreamWriter = New System.IO.StreamWriter(fsOut, encodingToUse)
+
+        For Each nextRecord As GDTRecord In GDTrecords
+            nextRecord.writeToStream(StrW)
+        Next
+
+        StrW.Close()
+        fsOut.Close()
+
+    End Sub
+
+End Class
