@@ -212,10 +212,9 @@ Public Class AgentMainWindow
         End If
 
         ' Hiding happens after both services are started, so starting minimized does not delay
-        ' them.
-        If My.Application.startMinimized Then
-            Visible = False
-        End If
+        ' them. It is posted: Mono raises Shown inside the constructor, before the command line
+        ' is read, and Application.Run shows the window again.
+        BeginInvoke(New MethodInvoker(Sub() If My.Application.startMinimized Then Visible = False))
 
         Dim showLorbevikGdt1 As ToolStripMenuItem = New ToolStripMenuItem("Lorbevik-GDT anzeigen", Nothing, New EventHandler(AddressOf showLorbevikGDT_Click))
         Dim seperator1 As ToolStripSeparator = New ToolStripSeparator()

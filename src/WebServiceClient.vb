@@ -247,7 +247,7 @@ Public Class WebServiceClient
                                         ' Whole-number parts ignore any time in the column.
                                         ' Example: 07.03.1980 adds Year = 1980, month = 3, day =
                                         ' 7.
-                                        terminQuery = terminQuery & " and Year(geburtsdatum) = " & Year(t.Geburtsdatum) & "  and month(geburtsdatum) = " & Month(t.Geburtsdatum) & "  and day(geburtsdatum) = " & Day(t.Geburtsdatum)
+                                        terminQuery = terminQuery & " and Year(geburtsdatum) = " & Year(t.Geburtsdatum) & "  and month(geburtsdatum) = " & Month(t.Geburtsdatum) & "  and day(geburtsdatum) = " & DateAndTime.Day(t.Geburtsdatum)
                                     End If
                                     cmd = New SqlCommand(terminQuery, conn)
                                     cmd.Parameters.AddWithValue("@vorname", t.Vorname)

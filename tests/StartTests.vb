@@ -1,0 +1,14 @@
+Public Class StartTests
+
+    <Fact>
+    Public Sub MainWindowWithDefaultSettingsReportsBothSidesDisabled()
+        ResetSettings()
+        Using window = NewMainWindow()
+            Assert.Contains("PVS-Auswertung deaktiviert, wird nicht gestartet.", window.DirectoryOutput.Text)
+            Assert.Contains("Termin-Download deaktiviert, wird nicht gestartet.", window.WebServiceOutput.Text)
+            Assert.False(window.UploadStartButton.Enabled)
+            Assert.False(window.DownloadStartButton.Enabled)
+        End Using
+    End Sub
+
+End Class
