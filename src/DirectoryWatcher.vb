@@ -156,6 +156,11 @@ Public Class DirectoryWatcher
                     ' the page.
                     startInfo.Verb = "open"
                     startInfo.FileName = terminUrl
+                    ' Mono cannot open a URL through the shell: on Unix xdg-open gets it as argument.
+                    If Environment.OSVersion.Platform = PlatformID.Unix Then
+                        startInfo.FileName = "xdg-open"
+                        startInfo.Arguments = terminUrl
+                    End If
                     startBrowserProcess.Start()
 
                 End If

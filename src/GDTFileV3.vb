@@ -188,7 +188,8 @@ Public Class GDTFileV3
         ElseIf fieldtype = GdtFieldType.Nachname Then
             Return patient.Nachname
         ElseIf fieldtype = GdtFieldType.Geburtsdatum Then
-            Return patient.Vorname
+            ' Without leading zeros, as GDTFileV1 and GDTFileV2 give it, e.g. 5.3.1980.
+            Return If(patient.Geburtsdatum = Nothing, Nothing, patient.Geburtsdatum.ToString("d.M.yyyy"))
         ElseIf fieldtype = GdtFieldType.Strasse Then
             Return patient.Strasse
         ElseIf fieldtype = GdtFieldType.PLZ Then

@@ -17,11 +17,17 @@ Module TestSupport
     End Sub
 
     ''' <summary>
-    ''' The main window as My.Forms makes it; under Mono its Shown handler runs inside the constructor.
+    ''' Runs a test with the main window as My.Forms makes it (under Mono its Shown handler runs inside
+    ''' the constructor), then closes it as Datei → Beenden does, which stops both sides.
     ''' </summary>
-    Public Function NewMainWindow() As Global.CaltaRio.AgentMainWindow
-        Return New Global.CaltaRio.AgentMainWindow()
-    End Function
+    Public Sub WithMainWindow(test As Action(Of Global.CaltaRio.AgentMainWindow))
+        Dim window As New Global.CaltaRio.AgentMainWindow()
+        Try
+            test(window)
+        Finally
+            window.Close()
+        End Try
+    End Sub
 
     ''' <summary>
     ''' Pumps this thread's messages, through which the program's threads report, until the condition holds.
@@ -35,5 +41,31 @@ Module TestSupport
         End While
         Return True
     End Function
+
+    Public Function NewTempDirectory() As String
+        Dim dir = Path.Combine(Path.GetTempPath(), "caltario-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Return dir
+    End Function
+
+    ''' <summary>
+    ''' A path below the repository's top folder, from the test assembly in tests/bin/Debug/net48.
+    ''' </summary>
+    Public Function RepositoryPath(relative As String) As String
+        Return Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(TestSupport).Assembly.Location), "..", "..", "..", "..", relative))
+    End Function
+
+    ''' <summary>
+    ''' A GDT file's bytes: each field ("3101Müller") as one line with its length in front and CR LF behind.
+    ''' </summary>
+    Public Function GdtBytes(encoding As Text.Encoding, ParamArray fields As String()) As Byte()
+        Dim text As New Text.StringBuilder()
+        For Each field In fields
+            text.Append((field.Length + 5).ToString("000") & field & vbCrLf)
+        Next
+        Return encoding.GetBytes(text.ToString())
+    End Function
+
+    Public ReadOnly Property Cp437 As Text.Encoding = Text.Encoding.GetEncoding(437)
 
 End Module
