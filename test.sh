@@ -1,6 +1,7 @@
 #!/usr/bin/env bash
 # Builds everything and runs all tests, then prints the totals as "N passed, N failed".
-# It sets up what the tests need: MONO_IOMAP=all and a display (Xvfb where none is set).
+# It sets up what the tests need: MONO_IOMAP=all, a display (Xvfb where none is set) and MariaDB with the
+# sample x.isynet database (stubs/mariadb.sh); the tests start the other stand-ins themselves.
 set -uo pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
@@ -13,6 +14,8 @@ if [ -z "${DISPLAY:-}" ]; then
   export DISPLAY=:$n
   sleep 1
 fi
+
+stubs/mariadb.sh || { echo "0 passed, 1 failed"; exit 1; }
 
 # The tests save the program's settings: keep them apart from the user's.
 export XDG_DATA_HOME=$(mktemp -d)

@@ -71,13 +71,13 @@ Public Class GDTRecord
     End Function
 
     Public Sub writeToStream(ByRef writer As StreamWriter)
-        ' 3 length digits plus 4 code characters, then 2 for the line break. This assumes
-        ' WriteLine ends the line with CR LF.
+        ' 3 length digits plus 4 code characters, then 2 for the line break. CR LF is written
+        ' explicitly, since WriteLine ends a line with LF only under Mono.
         Dim length As Integer = 7
         If contents IsNot Nothing Then
             length += contents.Length
         End If
         length += 2
-        writer.WriteLine(length.ToString("000") & fieldCode & contents)
+        writer.Write(length.ToString("000") & fieldCode & contents & vbCrLf)
     End Sub
 End Class

@@ -131,7 +131,7 @@ Public Class WebServiceClient
             Else
                 ' Systemname is part of the URL path, which is why an empty value stops the thread
                 ' above.
-                webServiceUrl = "https://www.lorbevik.de/" & My.Settings.Systemname & "/tlgdt/GDTService.asmx"
+                webServiceUrl = My.Settings.WebServiceBaseUrl & My.Settings.Systemname & "/tlgdt/GDTService.asmx"
             End If
 
             ' An empty WebProxy has no address, so requests go direct and the system proxy is

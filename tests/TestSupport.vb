@@ -10,10 +10,16 @@ Module TestSupport
     End Property
 
     ''' <summary>
-    ''' Every setting back at its default, as on a new installation.
+    ''' Every setting back at its default, as on a new installation. (Settings.Reset would reload what
+    ''' an earlier test's Save wrote.)
     ''' </summary>
     Public Sub ResetSettings()
-        Settings.Reset()
+        For Each setting As Configuration.SettingsProperty In Settings.Properties
+            Dim text = CStr(setting.DefaultValue)
+            Settings(setting.Name) = If(String.IsNullOrEmpty(text) AndAlso setting.PropertyType IsNot GetType(String),
+                                        Activator.CreateInstance(setting.PropertyType),
+                                        ComponentModel.TypeDescriptor.GetConverter(setting.PropertyType).ConvertFromInvariantString(text))
+        Next
     End Sub
 
     ''' <summary>

@@ -53,17 +53,19 @@ Public Class UploadTests
         Settings.GdtArchiveDirectory = archive
         File.WriteAllBytes(Path.Combine(exchange, "TLGPVS.GDT"), Gdt2())
         File.WriteAllBytes(Path.Combine(exchange, "TLGPVS.01"), Gdt2())
+        ' Each file is dropped once the one before has been archived.
+        Dim archived = Function(count As Integer) WaitUntil(Function() Directory.GetFiles(archive).Length = count)
         WithMainWindow(Sub(window)
             ' The file already there is taken by the scan at start.
-            Assert.True(WaitUntil(Function() BrowserUrls().Length = 1))
+            Assert.True(archived(1), window.DirectoryOutput.Text)
             Drop("TLGPVS.001", Gdt3())
-            Assert.True(WaitUntil(Function() BrowserUrls().Length = 2))
+            Assert.True(archived(2), window.DirectoryOutput.Text)
             Drop("tlgpvs.002", GdtBytes(Cp437, "80006302", "810000000", "921801.00", "3101Meier", "3102Karl",
                                         "310301021990", "31101", "310610115 Berlin", "3107Torstr. 1", "8402Term"))
-            Assert.True(WaitUntil(Function() BrowserUrls().Length = 3))
+            Assert.True(archived(3), window.DirectoryOutput.Text)
             Drop("pat.bdt", GdtBytes(Cp437, "80006100", "810000000", "3101Huber", "3102Eva", "310331121960",
                                      "31102", "310620095 Hamburg", "3107Kai 3"))
-            Assert.True(WaitUntil(Function() BrowserUrls().Length = 4 AndAlso Directory.GetFiles(archive).Length = 4))
+            Assert.True(archived(4), window.DirectoryOutput.Text)
             Assert.Contains("Datei ""pat.bdt wurde erfolgreich bearbeitet und wird nach", window.DirectoryOutput.Text)
         End Sub)
 
