@@ -2,7 +2,8 @@
 # Starts CaltaRio under Mono with MONO_IOMAP=all, with its stand-ins: MariaDB with the sample x.isynet
 # database, the SQL Server stand-in on port $CALTARIO_ISYNET_PORT (14330) and the booking service
 # stand-in on port $CALTARIO_BOOKING_PORT (18080), which WebServiceBaseUrl in the exe.config is pointed
-# at. Where no display is set it starts Xvfb first. Its arguments go to the program, e.g. ./start.sh /minimized
+# at. Where no display is set it starts one (stubs/desktop.sh: Xvfb, openbox and trayer as
+# the tray). Its arguments go to the program, e.g. ./start.sh /minimized
 set -u
 here=$(cd "$(dirname "$0")" && pwd)
 exe="$here/src/bin/Debug/net48/CaltaRio.exe"
@@ -16,16 +17,15 @@ export MONO_IOMAP=all
 pids=()
 trap 'kill "${pids[@]}" 2>/dev/null' EXIT
 if [ -z "${DISPLAY:-}" ]; then
-  n=99; while [ -e /tmp/.X$n-lock ]; do n=$((n+1)); done
-  Xvfb :$n -screen 0 1280x1024x24 >/dev/null 2>&1 & pids+=($!)
-  export DISPLAY=:$n
-  sleep 1
+  . "$here/stubs/desktop.sh" 99
   echo "Display: $DISPLAY"
 fi
 
 # The browser stand-in (stubs/xdg-open) appends each booking URL to this file.
 export PATH="$here/stubs:$PATH"
 export CALTARIO_BROWSER_FILE="${CALTARIO_BROWSER_FILE:-$HOME/caltario-browser.txt}"
+# The default log folder goes under %USERPROFILE%, as on Windows.
+export USERPROFILE="${USERPROFILE:-$HOME}"
 
 "$here/stubs/mariadb.sh" || exit 1
 dotnet "$isynet" "${CALTARIO_ISYNET_PORT:-14330}" & pids+=($!)

@@ -1,19 +1,15 @@
 #!/usr/bin/env bash
 # Builds everything and runs all tests, then prints the totals as "N passed, N failed".
-# It sets up what the tests need: MONO_IOMAP=all, a display (Xvfb where none is set) and MariaDB with the
-# sample x.isynet database (stubs/mariadb.sh); the tests start the other stand-ins themselves.
+# It sets up what the tests need: MONO_IOMAP=all, a display (where none is set, stubs/desktop.sh:
+# Xvfb, openbox and trayer) and MariaDB with the sample x.isynet database (stubs/mariadb.sh);
+# the tests start the other stand-ins themselves.
 set -uo pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
 
 pids=()
 trap 'kill "${pids[@]}" 2>/dev/null' EXIT
-if [ -z "${DISPLAY:-}" ]; then
-  n=90; while [ -e /tmp/.X$n-lock ]; do n=$((n+1)); done
-  Xvfb :$n -screen 0 1280x1024x24 >/dev/null 2>&1 & pids+=($!)
-  export DISPLAY=:$n
-  sleep 1
-fi
+[ -n "${DISPLAY:-}" ] || . stubs/desktop.sh 90
 
 stubs/mariadb.sh || { echo "0 passed, 1 failed"; exit 1; }
 

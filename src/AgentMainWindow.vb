@@ -283,6 +283,9 @@ Public Class AgentMainWindow
 
     Protected Sub AgentMainWindow_Closing(sender As Object, e As EventArgs) Handles Me.FormClosing
         shutdown()
+        ' Mono does not add NotifyIcon1 to components, so the form's Dispose leaves it in the tray,
+        ' and its finalizer then hangs the exit.
+        NotifyIcon1.Dispose()
         If (logFileWriter IsNot Nothing) Then
             logFileWriter.Close()
             logFileWriter = Nothing

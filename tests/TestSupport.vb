@@ -31,8 +31,26 @@ Module TestSupport
         Try
             test(window)
         Finally
-            window.Close()
+            If Not window.IsDisposed Then window.Close()
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Runs an action that opens a modal window (a dialog or a message box) and hands that window to
+    ''' handle once it is shown; handle has to close it.
+    ''' </summary>
+    Public Sub WithModal(open As Action, handle As Action(Of Form))
+        Dim timer As New Timer With {.Interval = 100}
+        AddHandler timer.Tick, Sub()
+                                   Dim modal = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Modal)
+                                   If modal IsNot Nothing Then
+                                       timer.Stop()
+                                       handle(modal)
+                                   End If
+                               End Sub
+        timer.Start()
+        open()
+        timer.Dispose()
     End Sub
 
     ''' <summary>
