@@ -35,7 +35,7 @@ Public Class UploadTests
     End Sub
 
     Private Function Gdt2() As Byte()
-        Return GdtBytes(Cp437, "80006302", "810000000", "9206" & "2", "921802.10", "300012345", "3101Müller", "3102Jürgen",
+        Return GdtBytes(Cp437, "80006302", "810000000", "92062", "921802.10", "300012345", "3101Müller", "3102Jürgen",
                         "3100von", "310305031980", "31101", "310612345 Bad Tölz", "3107Hauptstraße 5")
     End Function
 
