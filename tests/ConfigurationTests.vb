@@ -75,7 +75,7 @@ Public Class ConfigurationTests
         WithMainWindow(Sub(window)
                            Dim config = OpenConfiguration(window)
                            Dim press As New KeyPressEventArgs(key)
-                           GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(config.CatchAllPatientennummer, {press})
+                           Raise(config.CatchAllPatientennummer, "OnKeyPress", press)
                            Assert.Equal(swallowed, press.Handled)
                            config.Close()
                        End Sub)

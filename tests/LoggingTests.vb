@@ -36,7 +36,7 @@ Public Class LoggingTests
                            window.EinstellungenToolStripMenuItem.PerformClick()
                            Dim config = Application.OpenForms.OfType(Of ConfigurationWindow)().Single()
                            ' A message box tells that the folder was made.
-                           WithModal(Sub() GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(config.LoggingEnabledCheckbox, {EventArgs.Empty}),
+                           WithModal(Sub() Raise(config.LoggingEnabledCheckbox, "OnClick", EventArgs.Empty),
                                      Sub(box) box.Close())
                            Assert.True(config.LoggingEnabledCheckbox.Checked)
                            Assert.Equal(profile & "\GDT-Lorbevik-Logs", config.GDTLogDirectoryText.Text)

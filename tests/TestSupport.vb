@@ -66,6 +66,13 @@ Module TestSupport
         Return True
     End Function
 
+    ''' <summary>
+    ''' Calls a control's protected On... method, as a user's key press or click raises it.
+    ''' </summary>
+    Public Sub Raise(target As Object, onMethod As String, args As EventArgs)
+        target.GetType().GetMethod(onMethod, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(target, {args})
+    End Sub
+
     Public Function NewTempDirectory() As String
         Dim dir = Path.Combine(Path.GetTempPath(), "caltario-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)

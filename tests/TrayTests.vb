@@ -9,8 +9,7 @@ Public Class TrayTests
     End Sub
 
     Private Shared Sub ClickTrayIcon(window As AgentMainWindow)
-        GetType(NotifyIcon).GetMethod("OnMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(
-            window.NotifyIcon1, {New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)})
+        Raise(window.NotifyIcon1, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
     End Sub
 
     Private Shared Function Minimize(window As AgentMainWindow) As Boolean
