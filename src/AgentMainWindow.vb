@@ -228,12 +228,15 @@ Public Class AgentMainWindow
 
     End Sub
 
+    ' The download thread calls these two. The icon is changed on the window's thread: Mono disposes
+    ' the previous bitmap on the calling thread while the tray may be painting it. As with the
+    ' output, a call after the window is disposed is dropped.
     Public Sub trayIconNormal()
-        NotifyIcon1.Icon = My.Resources.connect0
+        If Not IsDisposed Then Invoke(New MethodInvoker(Sub() NotifyIcon1.Icon = My.Resources.connect0))
     End Sub
 
     Public Sub trayIconError()
-        NotifyIcon1.Icon = My.Resources.connect3
+        If Not IsDisposed Then Invoke(New MethodInvoker(Sub() NotifyIcon1.Icon = My.Resources.connect3))
     End Sub
 
     Public Sub beenden_Click(sender As Object, e As EventArgs)

@@ -45,10 +45,16 @@ Public Class TrayTests
     End Sub
 
     <Fact>
-    Public Sub TrayIconSwitchesBetweenNormalAndError()
+    Public Sub TrayIconSwitchesBetweenNormalAndErrorOnTheWindowsThread()
         Dim colour = Function(icon As Drawing.Icon) icon.ToBitmap().GetPixel(8, 8)
         WithMainWindow(Sub(window)
-                           window.trayIconError()
+                           ' The download thread switches the icon; until the window's thread takes the call, it stays.
+                           Dim normal = window.NotifyIcon1.Icon
+                           Dim downloadThread As New Threading.Thread(AddressOf window.trayIconError)
+                           downloadThread.Start()
+                           Assert.False(downloadThread.Join(500))
+                           Assert.Same(normal, window.NotifyIcon1.Icon)
+                           Assert.True(WaitUntil(Function() Not downloadThread.IsAlive))
                            Assert.Equal(colour(Global.CaltaRio.My.Resources.connect3), colour(window.NotifyIcon1.Icon))
                            window.trayIconNormal()
                            Assert.Equal(colour(Global.CaltaRio.My.Resources.connect0), colour(window.NotifyIcon1.Icon))
