@@ -57,6 +57,18 @@ Public Class ConfigurationTests
     End Sub
 
     <Fact>
+    Public Sub IdsAndCharsetKeepTheirDefaultsThroughSaveAndReload()
+        ' As on a new installation: the three at their defaults, never assigned.
+        Dim fresh As New Global.CaltaRio.My.MySettings()
+        For Each name In {"AgentId", "ZielPvsId", "GdtCharset"}
+            fresh.PropertyValues.Add(New Configuration.SettingsPropertyValue(fresh.Properties(name)))
+        Next
+        fresh.Save()
+        fresh.Reload()
+        Assert.Equal({"TLG", "PVS", "Codepage 437"}, {fresh.AgentId, fresh.ZielPvsId, fresh.GdtCharset})
+    End Sub
+
+    <Fact>
     Public Sub AbbrechenClosesWithoutStoringTheTextFields()
         Settings.Systemname = "SYS"
         WithMainWindow(Sub(window)
