@@ -163,9 +163,21 @@ Public Class AgentMainWindow
     Protected Sub AgentMainWindow_Shown(sender As Object, e As EventArgs) Handles Me.Shown
         ' The count includes this process, so more than one means another instance is running.
         Dim nbProcess As Integer = Process.GetProcessesByName(System.IO.Path.GetFileNameWithoutExtension(Assembly.GetEntryAssembly().Location)).Count
+        ' Under Mono every program's process is named after Mono; its command line names the exe.
+        If Environment.OSVersion.Platform = PlatformID.Unix Then
+            nbProcess = 0
+            For Each otherProcess In Process.GetProcesses()
+                Try
+                    If File.ReadAllText("/proc/" & otherProcess.Id & "/cmdline").Split(ChrW(0)).Any(Function(arg) System.IO.Path.GetFileName(arg) = System.IO.Path.GetFileName(Assembly.GetEntryAssembly().Location)) Then nbProcess += 1
+                Catch ex As IOException
+                    ' The process ended after it was listed.
+                End Try
+            Next
+        End If
         If nbProcess > 1 Then
             MsgBox("Der Lorbevik GDT-Agent ist bereits aktiv.")
-            System.Windows.Forms.Application.Exit()
+            ' Posted: Mono raises Shown inside the constructor, which would go on with the form that Exit closes.
+            BeginInvoke(New MethodInvoker(AddressOf System.Windows.Forms.Application.Exit))
             Return
         End If
 
