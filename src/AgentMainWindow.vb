@@ -165,10 +165,11 @@ Public Class AgentMainWindow
         Dim nbProcess As Integer = Process.GetProcessesByName(System.IO.Path.GetFileNameWithoutExtension(Assembly.GetEntryAssembly().Location)).Count
         ' Under Mono every program's process is named after Mono; its command line names the exe.
         If Environment.OSVersion.Platform = PlatformID.Unix Then
+            Dim exeName As String = System.IO.Path.GetFileName(Assembly.GetEntryAssembly().Location)
             nbProcess = 0
             For Each otherProcess In Process.GetProcesses()
                 Try
-                    If File.ReadAllText("/proc/" & otherProcess.Id & "/cmdline").Split(ChrW(0)).Any(Function(arg) System.IO.Path.GetFileName(arg) = System.IO.Path.GetFileName(Assembly.GetEntryAssembly().Location)) Then nbProcess += 1
+                    If File.ReadAllText("/proc/" & otherProcess.Id & "/cmdline").Split(ChrW(0)).Any(Function(arg) System.IO.Path.GetFileName(arg) = exeName) Then nbProcess += 1
                 Catch ex As IOException
                     ' The process ended after it was listed.
                 End Try
