@@ -65,8 +65,8 @@ Public Class BDTFile
             fs = Nothing
         Catch ex As Exception
 
-            ' Errors are not rethrown. Interpretation goes on with the records read so far, or
-            ' with Nothing if the reader could not be created; fs is closed in either case.
+            ' fs is closed in either case, and the error refuses the file with its reason for the
+            ' user.
             If StrR IsNot Nothing Then
                 StrR.Close()
                 StrR = Nothing
@@ -77,6 +77,7 @@ Public Class BDTFile
                     fs = Nothing
                 End If
             End If
+            Throw New GDTUserException(ex.Message)
 
         End Try
 
@@ -257,7 +258,8 @@ Public Class BDTFile
             ' line break. writeToStream has to produce that layout for the stored length to match.
             ' Lengths are counted in characters, not encoded bytes.
             fileSizeInChars += 7
-            If Not currentRecord.contents Is Nothing Then
+            ' The 8100 contents are replaced by the length field, which is counted below.
+            If Not currentRecord.contents Is Nothing AndAlso currentRecord IsNot lengthField8100 Then
                 fileSizeInChars += currentRecord.contents.Length
             End If
             fileSizeInChars += 2 ' Zeilenumbruch.
@@ -269,13 +271,12 @@ Public Class BDTFile
         ' In die Längenangabe muss die Längenangabe auch umfaßt sein. Bei 230+4 = 234 Zeichen geht es von 995 auf 1000-er-Anzahl über!
         Dim tmpS As String = fileSizeInChars.ToString("00000")
         Dim tmpIfLengthincludingLengthOfLengthItself As Integer = fileSizeInChars + tmpS.Length
-        ' Raises the count until it and the count plus the field width have the same number of
-        ' digits. For example, 995 gives 1000, so the count climbs to 1000 and "01005" is stored.
-        While (tmpIfLengthincludingLengthOfLengthItself.ToString().Length > fileSizeInChars.ToString().Length)
+        ' The field is five digits wide, and wider only past 99999 characters. For example, 995
+        ' characters and the field give "01000".
+        While (tmpIfLengthincludingLengthOfLengthItself.ToString("00000").Length > tmpS.Length)
 
-            fileSizeInChars = fileSizeInChars + 1
             ' Neu berechnen:
-            tmpS = fileSizeInChars.ToString("00000")
+            tmpS = tmpIfLengthincludingLengthOfLengthItself.ToString("00000")
             tmpIfLengthincludingLengthOfLengthItself = fileSizeInChars + tmpS.Length
         End While
 

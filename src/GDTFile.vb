@@ -117,76 +117,82 @@ Public MustInherit Class GDTFile
             Return Nothing
         End If
 
-        ' Find out the GDT file version and select the class encapsulating that version, 
-        ' call the constructor to parse its file contents. Throw exceptions if we can't
-        ' find the correct class because of an invalid version number in the file.
-        gdtFileClassType = Nothing
-
-        ' A ".bdt" extension, in any letter case, selects BDTFile without reading field 9218.
-        If Not String.IsNullOrEmpty(filename.Extension) AndAlso String.Compare(filename.Extension, ".BDT", True) = 0 Then
-
-            gdtFileClassType = Type.GetType(MethodBase.GetCurrentMethod.DeclaringType.Namespace + ".BDTFile")
-
-        Else
-
-            versionString = GDTFile.getSingleFieldContentsFromFile(fs, "9218")
-
-            versionOfThisGdtFile = 0
-
-            ' A missing or empty version field counts as version 2. "02.10", "2.10", "210" and
-            ' "0210" all give 2. Any other form leaves 0 and is rejected below.
-            If IsNothing(versionString) OrElse versionString.Length = 0 Then
-                versionOfThisGdtFile = 2
-            ElseIf Regex.IsMatch(versionString, "^0?1\.?[0-9]{2}$") Then
-                versionOfThisGdtFile = 1
-            ElseIf Regex.IsMatch(versionString, "^0?2\.?[0-9]{2}$") Then
-                versionOfThisGdtFile = 2
-            ElseIf Regex.IsMatch(versionString, "^0?3\.?[0-9]{2}$") Then
-                versionOfThisGdtFile = 3
-            End If
-
-            If versionOfThisGdtFile < 1 Or versionOfThisGdtFile > 3 Then
-                errorMessage = "Unsupported GDT file version " + CStr(versionOfThisGdtFile) + "."
-                Throw New GDTUserException(errorMessage)
-            End If
-
-            ' Use reflection to select and parse this file by calling
-            ' the two-arg constructor
-            Try
-                gdtFileClassType = Type.GetType(MethodBase.GetCurrentMethod.DeclaringType.Namespace + ".GDTFileV" + CStr(versionOfThisGdtFile))
-            Catch e As Exception
-                MsgBox(e.Message)
-                errorMessage = "Klasse GDTFileV" + CStr(versionOfThisGdtFile) + " nicht gefunden."
-                Throw New GDTUserException(errorMessage)
-            End Try
-
-        End If
-
-        If gdtFileClassType Is Nothing Then
-            errorMessage = "Typ " + gdtFileClassType.Name + " nicht gefunden."
-            Throw New GDTUserException(errorMessage)
-        End If
-
-        ' Prepare constructor call
-        constructorArgumentsTypes = {GetType(FileStream).MakeByRefType, GetType(String)}
-        ' The lookup asks for a ByRef FileStream, so a subclass constructor taking the stream
-        ' ByVal would not be found.
-        contructorInfos = gdtFileClassType.GetConstructor(constructorArgumentsTypes)
-
-        If contructorInfos Is Nothing Then
-            errorMessage = "Internal error, could not find constructor."
-            Throw New GDTUserException(errorMessage)
-        End If
-
-        ' Create object
         Try
-            ' The configured charset is only the default for files that do not declare their own
-            ' charset.
-            Return contructorInfos.Invoke(New Object() {fs, My.Settings.GdtCharset})
-        Catch e As TargetInvocationException
-            ' Unwrapping lets a GDTUserException from the subclass constructor reach
-            ' evaluateGdtFile's handler.
-            Throw e.InnerException
+            ' Find out the GDT file version and select the class encapsulating that version, 
+            ' call the constructor to parse its file contents. Throw exceptions if we can't
+            ' find the correct class because of an invalid version number in the file.
+            gdtFileClassType = Nothing
+
+            ' A ".bdt" extension, in any letter case, selects BDTFile without reading field 9218.
+            If Not String.IsNullOrEmpty(filename.Extension) AndAlso String.Compare(filename.Extension, ".BDT", True) = 0 Then
+
+                gdtFileClassType = Type.GetType(MethodBase.GetCurrentMethod.DeclaringType.Namespace + ".BDTFile")
+
+            Else
+
+                versionString = GDTFile.getSingleFieldContentsFromFile(fs, "9218")
+
+                versionOfThisGdtFile = 0
+
+                ' A missing or empty version field counts as version 2. "02.10", "2.10", "210" and
+                ' "0210" all give 2. Any other form leaves 0 and is rejected below.
+                If IsNothing(versionString) OrElse versionString.Length = 0 Then
+                    versionOfThisGdtFile = 2
+                ElseIf Regex.IsMatch(versionString, "^0?1\.?[0-9]{2}$") Then
+                    versionOfThisGdtFile = 1
+                ElseIf Regex.IsMatch(versionString, "^0?2\.?[0-9]{2}$") Then
+                    versionOfThisGdtFile = 2
+                ElseIf Regex.IsMatch(versionString, "^0?3\.?[0-9]{2}$") Then
+                    versionOfThisGdtFile = 3
+                End If
+
+                If versionOfThisGdtFile < 1 Or versionOfThisGdtFile > 3 Then
+                    errorMessage = "Unsupported GDT file version " + CStr(versionOfThisGdtFile) + "."
+                    Throw New GDTUserException(errorMessage)
+                End If
+
+                ' Use reflection to select and parse this file by calling
+                ' the two-arg constructor
+                Try
+                    gdtFileClassType = Type.GetType(MethodBase.GetCurrentMethod.DeclaringType.Namespace + ".GDTFileV" + CStr(versionOfThisGdtFile))
+                Catch e As Exception
+                    MsgBox(e.Message)
+                    errorMessage = "Klasse GDTFileV" + CStr(versionOfThisGdtFile) + " nicht gefunden."
+                    Throw New GDTUserException(errorMessage)
+                End Try
+
+            End If
+
+            If gdtFileClassType Is Nothing Then
+                errorMessage = "Typ für Datei " + filename.Name + " nicht gefunden."
+                Throw New GDTUserException(errorMessage)
+            End If
+
+            ' Prepare constructor call
+            constructorArgumentsTypes = {GetType(FileStream).MakeByRefType, GetType(String)}
+            ' The lookup asks for a ByRef FileStream, so a subclass constructor taking the stream
+            ' ByVal would not be found.
+            contructorInfos = gdtFileClassType.GetConstructor(constructorArgumentsTypes)
+
+            If contructorInfos Is Nothing Then
+                errorMessage = "Internal error, could not find constructor."
+                Throw New GDTUserException(errorMessage)
+            End If
+
+            ' Create object
+            Try
+                ' The configured charset is only the default for files that do not declare their own
+                ' charset.
+                Return contructorInfos.Invoke(New Object() {fs, My.Settings.GdtCharset})
+            Catch e As TargetInvocationException
+                ' Unwrapping lets a GDTUserException from the subclass constructor reach
+                ' evaluateGdtFile's handler.
+                Throw e.InnerException
+            End Try
+        Catch
+            ' A refused file must not stay locked, or later scans could neither read nor move it.
+            fs.Close()
+            Throw
         End Try
 
     End Function

@@ -40,7 +40,7 @@ Public Class GDTFileV1
         ' Without field 9206 the configured charset name handed in by parseFromFile is used.
         If Not charsetCode Is Nothing Then
             ' Parse GDT character set specification
-            If Regex.IsMatch(charsetCode, "^1|2|3$") Then
+            If Regex.IsMatch(charsetCode, "^(1|2|3)$") Then
                 encodingToUse = Globals.getEncodingForGdtCharset(Integer.Parse(charsetCode))
             Else
                 output = "Unbekannter Zeichensatzcode """ + charsetCode + """."
@@ -77,6 +77,7 @@ Public Class GDTFileV1
                 fs.Close()
                 fs = Nothing
             End If
+            Throw New GDTUserException(e.Message)
         End Try
 
         ' Parse the whole file with parameters
@@ -282,7 +283,8 @@ Public Class GDTFileV1
             ' Each line counts its contents plus three length digits, four code characters and
             ' CR/LF.
             length += 7 ' 3 for record length, 4 for field code
-            If Not rec.contents Is Nothing Then
+            ' The 8100 contents are replaced by the length field, which is counted below.
+            If Not rec.contents Is Nothing AndAlso rec IsNot GDTRecordSatzlaenge Then
                 length += rec.contents.Length
             End If
             length += 2 ' CR/LF
@@ -292,12 +294,11 @@ Public Class GDTFileV1
             Throw New Exception("Kein Record mit Code 8100 gefunden.")
         End If
 
-        ' Increase length until adding the length's length doesn't change the length's length
+        ' Widen the length field until it holds the total that includes the field itself
         lengthString = length.ToString("00000")
         lengthStringLength = length + lengthString.Length
-        While lengthStringLength.ToString().Length > length.ToString().Length
-            length += 1
-            lengthString = length.ToString("00000")
+        While lengthStringLength.ToString("00000").Length > lengthString.Length
+            lengthString = lengthStringLength.ToString("00000")
             lengthStringLength = length + lengthString.Length
         End While
 

@@ -48,7 +48,7 @@ Public Class GDTFileV2
         If Not My.Settings.IgnoreFileCharset And fileCharsetCode IsNot Nothing Then
             ' Zeichensatzzuordnung bestimmen.
             ' Wenn unbekannt, dann Error.
-            If System.Text.RegularExpressions.Regex.IsMatch(fileCharsetCode, "^1|2|3$") Then
+            If System.Text.RegularExpressions.Regex.IsMatch(fileCharsetCode, "^(1|2|3)$") Then
                 fileEncoding = Globals.getEncodingForGdtCharset(Integer.Parse(fileCharsetCode))
             Else
                 Throw New GDTUserException("Unbekannter Zeichensatzcode """ & fileCharsetCode & """.")
@@ -86,8 +86,8 @@ Public Class GDTFileV2
             fs = Nothing
         Catch ex As Exception
 
-            ' Errors are not rethrown. Interpretation goes on with the records read so far, or
-            ' with Nothing if the reader could not be created; fs is closed in either case.
+            ' fs is closed in either case, and the error refuses the file with its reason for the
+            ' user.
             If StrR IsNot Nothing Then
                 StrR.Close()
                 StrR = Nothing
@@ -98,6 +98,7 @@ Public Class GDTFileV2
                     fs = Nothing
                 End If
             End If
+            Throw New GDTUserException(ex.Message)
 
         End Try
 
@@ -157,7 +158,7 @@ Public Class GDTFileV2
     End Sub
 
     Public Overrides Function getMajorVersionNumber() As Integer
-        Return 1
+        Return 2
     End Function
 
     ''' <summary>
@@ -312,7 +313,8 @@ Public Class GDTFileV2
             ' Assumes 7 characters per line besides the contents, plus a two-character line break,
             ' counted in characters rather than bytes. writeToStream must match this layout.
             fileSizeInChars += 7
-            If Not currentRecord.contents Is Nothing Then
+            ' The 8100 contents are replaced by the length field, which is counted below.
+            If Not currentRecord.contents Is Nothing AndAlso currentRecord IsNot lengthField8100 Then
                 fileSizeInChars += currentRecord.contents.Length
             End If
             fileSizeInChars += 2 ' Zeilenumbruch.
@@ -324,13 +326,12 @@ Public Class GDTFileV2
         ' In die Längenangabe muss die Längenangabe auch umfaßt sein. Bei 230+4 = 234 Zeichen geht es von 995 auf 1000-er-Anzahl über!
         Dim tmpS As String = fileSizeInChars.ToString("00000")
         Dim tmpIfLengthincludingLengthOfLengthItself As Integer = fileSizeInChars + tmpS.Length
-        ' Raises the count until it and the count plus the field width have equal digit counts.
-        ' For example, 995 gives 1000, so the count climbs to 1000 and "01005" is stored.
-        While (tmpIfLengthincludingLengthOfLengthItself.ToString().Length > fileSizeInChars.ToString().Length)
+        ' The field is five digits wide, and wider only past 99999 characters. For example, 995
+        ' characters and the field give "01000".
+        While (tmpIfLengthincludingLengthOfLengthItself.ToString("00000").Length > tmpS.Length)
 
-            fileSizeInChars = fileSizeInChars + 1
             ' Neu berechnen:
-            tmpS = fileSizeInChars.ToString("00000")
+            tmpS = tmpIfLengthincludingLengthOfLengthItself.ToString("00000")
             tmpIfLengthincludingLengthOfLengthItself = fileSizeInChars + tmpS.Length
         End While
 

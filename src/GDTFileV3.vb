@@ -19,7 +19,7 @@ Public Class GDTFileV3
         Dim charsetText As String = getSingleFieldContentsFromFile(fs, "9106")
         If charsetText IsNot Nothing Then
             ' The digit indexes GdtCharsetEncodings, whose slots 1 to 3 hold the code pages.
-            If System.Text.RegularExpressions.Regex.IsMatch(charsetText, "^1|2|3$") Then
+            If System.Text.RegularExpressions.Regex.IsMatch(charsetText, "^(1|2|3)$") Then
                 charsetEncoding = getEncodingForGdtCharset(Integer.Parse(charsetText))
             Else
                 Dim sError As String = "Unbekannter Zeichensatzcode """ & charsetText & """."
@@ -61,6 +61,8 @@ Public Class GDTFileV3
                     fs = Nothing
                 End If
             End If
+            ' A broken line refuses the file, with the reason for the user.
+            Throw New GDTUserException(ex.Message)
         End Try
 
         Dim paramF As New GDTFileParsingParameters(gdtRecordListe, charsetEncoding)
@@ -171,6 +173,10 @@ Public Class GDTFileV3
 
     Public Overrides Function getFieldValue(fieldtype As GDTFile.GdtFieldType) As String
         Dim patient As GDTobj_patient = CType(getGdtObject("patient"), GDTobj_patient)
+        ' A file without a patient object supplies no field.
+        If patient Is Nothing Then
+            Return Nothing
+        End If
 
         ' Geschlecht Unbekannt gives no salutation.
         If fieldtype = GdtFieldType.Anrede Then

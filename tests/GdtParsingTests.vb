@@ -35,6 +35,27 @@ Public Class GdtParsingTests
         Assert.Equal(message, ParseError("TLGPVS.GDT", Cp437.GetBytes(content)))
     End Sub
 
+    <Theory>
+    <InlineData("TLGPVS.GDT", "80006302,810000000,92181.00,92062")>
+    <InlineData("TLGPVS.GDT", "80006302,810000000,921802.10,92062")>
+    <InlineData("TLGPVS.GDT", "80006302,810000000,8200Obj_Kopfdaten,92183.00,91062")>
+    <InlineData("pat.bdt", "80006100,810000000,3101Huber")>
+    Public Sub ABrokenLineAfterVersionAndCharsetRefusesTheFile(name As String, fieldsBefore As String)
+        Dim content = GdtBytes(Cp437, fieldsBefore.Split(","c)).Concat(Cp437.GetBytes("0203102Karl" & vbCrLf)).ToArray()
+        Assert.Equal("Invalid line length 20, 13 chars found.", ParseError(name, content))
+    End Sub
+
+    <Theory>
+    <InlineData("921804.00")>
+    <InlineData("92067")>
+    Public Sub ARefusedFileIsNotLeftOpen(field As String)
+        Dim gdtPath = Path.Combine(NewTempDirectory(), "TLGPVS.GDT")
+        File.WriteAllBytes(gdtPath, GdtBytes(Cp437, "80006302", "810000000", field))
+        Assert.Throws(Of GDTUserException)(Function() GDTFile.parseFromFile(New FileInfo(gdtPath)))
+        ' The next scan opens it just as parseFromFile does.
+        File.Open(gdtPath, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Close()
+    End Sub
+
     <Fact>
     Public Sub OnlySatzart6302IsARequestUnlessExplicitRequestIsNotRequired()
         Dim satzart6301 = GdtBytes(Cp437, "80006301", "810000000", "92181.00", "3101Meier")
