@@ -355,10 +355,10 @@ Public Class AgentMainWindow
 
             Dim di As New DirectoryInfo(My.Settings.GdtLogDirectory)
 
-            For Each fsi As FileSystemInfo In di.GetFileSystemInfos
-                ' Days counts whole days only, so an entry created 30 days and 23 hours ago is
-                ' kept. Every entry in the directory is checked by creation time, not only files
-                ' named gdt-agent-*.
+            For Each fsi As FileSystemInfo In di.GetFiles("gdt-agent-*.txt")
+                ' Days counts whole days only, so a log file created 30 days and 23 hours ago is
+                ' kept. Only the agent's own log files are checked, by creation time; anything else
+                ' in the directory stays.
                 If (Now - fsi.CreationTime).Days > 30 Then
                     fsi.Delete()
                 End If
@@ -380,9 +380,10 @@ Public Class AgentMainWindow
                 ' A log directory of C:\Logs gives C:\Logs\gdt-agent-yyyy-MM-dd.txt, one file per
                 ' calendar day.
                 Dim logfilePath As String = My.Settings.GdtLogDirectory + "\gdt-agent-" + Today.ToString("yyyy-MM-dd") + ".txt"
-                logFileStream = System.IO.File.Open(logfilePath, FileMode.Append, FileAccess.Write)
+                ' Readers may open the log while the agent runs, and every line is written at once.
+                logFileStream = System.IO.File.Open(logfilePath, FileMode.Append, FileAccess.Write, FileShare.Read)
                 logFileStreamDate = Date.Today
-                logFileWriter = New StreamWriter(logFileStream)
+                logFileWriter = New StreamWriter(logFileStream) With {.AutoFlush = True}
             End If
             logFileWriter.Write("[" + getLogTimestamp() + "] " + output)
         End If

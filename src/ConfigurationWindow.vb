@@ -101,6 +101,12 @@ Public Class ConfigurationWindow
 
     Protected Sub SpeichernButton_Click(sender As Object, e As EventArgs) Handles SpeichernButton.Click
         Dim changed As Boolean = False
+        ' Pasted text or too many digits: nothing is stored, and the window stays open.
+        Dim catchAllNummer As Integer
+        If Not String.IsNullOrEmpty(CatchAllPatientennummer.Text) AndAlso Not Integer.TryParse(CatchAllPatientennummer.Text, catchAllNummer) Then
+            MsgBox("Catch-All Patientennummer """ & CatchAllPatientennummer.Text & """ ist keine gültige Zahl.")
+            Return
+        End If
         If GDTDirectoryText.Text.CompareTo(My.Settings.GdtExchangeDirectory) <> 0 Then
             My.Settings.GdtExchangeDirectory = GDTDirectoryText.Text
             changed = True
@@ -111,9 +117,11 @@ Public Class ConfigurationWindow
         End If
         If TlAgentGdtId.Text.CompareTo(My.Settings.AgentId) <> 0 Then
             My.Settings.AgentId = TlAgentGdtId.Text
+            changed = True
         End If
         If PvsAgentId.Text.CompareTo(My.Settings.ZielPvsId) <> 0 Then
             My.Settings.ZielPvsId = PvsAgentId.Text
+            changed = True
         End If
         ' An empty Systemname is never saved. Clearing the box keeps the old value.
         If Not String.IsNullOrEmpty(SystemnameBox.Text) AndAlso Not SystemnameBox.Text.Equals(My.Settings.Systemname) Then
@@ -173,7 +181,7 @@ Public Class ConfigurationWindow
             If String.IsNullOrEmpty(CatchAllPatientennummer.Text) Then
                 My.Settings.CatchAllPatientennummer = 0
             Else
-                My.Settings.CatchAllPatientennummer = Integer.Parse(CatchAllPatientennummer.Text)
+                My.Settings.CatchAllPatientennummer = catchAllNummer
             End If
             changed = True
         End If

@@ -162,6 +162,7 @@ Public Class DirectoryWatcher
                         startInfo.Arguments = terminUrl
                     End If
                     startBrowserProcess.Start()
+                    startBrowserProcess.Dispose()
 
                 End If
 
@@ -194,13 +195,23 @@ Public Class DirectoryWatcher
                         ' Removing the file keeps the next scan from opening the booking page a
                         ' second time.
                         File.Delete(item.FullName)
+                    Catch e As IOException
+                        ' The archive directory is gone or the file is held open elsewhere: the file
+                        ' stays, and a later scan takes it again.
+                        output = "Datei """ + item.Name + """ kann nicht verschoben werden: " + e.Message + vbCrLf
+                        appendToOutput(output)
                     End Try
                 Else
                     output = "Datei """ + item.Name + " wurde erfolgreich bearbeitet und wird gelöscht." + vbCrLf
                     appendToOutput(output)
                     ' Without an archive directory a parsed file is always deleted, for the same
                     ' reason.
-                    File.Delete(item.FullName)
+                    Try
+                        File.Delete(item.FullName)
+                    Catch e As IOException
+                        output = "Datei """ + item.Name + """ kann nicht gelöscht werden: " + e.Message + vbCrLf
+                        appendToOutput(output)
+                    End Try
                 End If
 
             End If

@@ -92,7 +92,8 @@ Public Class WebServiceClient
                 cmd.Dispose()
                 cmd = Nothing
             End If
-            If conn.State <> ConnectionState.Closed Then
+            ' conn stays Nothing when the connection string cannot be read.
+            If conn IsNot Nothing AndAlso conn.State <> ConnectionState.Closed Then
                 conn.Close()
                 conn = Nothing
             End If
@@ -204,8 +205,8 @@ Public Class WebServiceClient
                         ElseIf (servResult.Length >= 12 AndAlso String.Compare(servResult.Substring(0, 12), "Neue Termine") = 0) Then
                             ' The first line is a header; every further line is one tab-separated
                             ' booking. The last line's TerminNr becomes the resume point, so the
-                            ' service's line order decides it. A header-only reply leaves
-                            ' newestTerminNr at 0.
+                            ' service's line order decides it. A header-only reply keeps the resume
+                            ' point, and a sync restart stays on.
                             Dim lines = servResult.Split(vbLf)
                             Dim linecount As Int64 = 1
                             Dim newestTerminNr As Int64
@@ -222,12 +223,14 @@ Public Class WebServiceClient
                             Next
 
                             'Update status.
-                            My.Settings.LetzteTerminNr = newestTerminNr
-                            My.Settings.SyncNeustartEnabled = False
-                            My.Settings.Save()
+                            If termine.Count > 0 Then
+                                My.Settings.LetzteTerminNr = newestTerminNr
+                                My.Settings.SyncNeustartEnabled = False
+                                My.Settings.Save()
 
-                            reqParams.letzteTerminNr = newestTerminNr
-                            reqParams.syncStartDateTime = Nothing
+                                reqParams.letzteTerminNr = newestTerminNr
+                                reqParams.syncStartDateTime = Nothing
+                            End If
 
                             'Look for matches between received Src-system Patientennummern and the Zielsystem.ZielPvsId
                             Try
@@ -291,44 +294,56 @@ Public Class WebServiceClient
                             Dim outputFileNumber As Integer = My.Settings.NextGdtOutputSuffixNumber
                             Dim originalOutputFileNumber As Integer
                             For Each t In termine
-                                originalOutputFileNumber = outputFileNumber
-                                Dim newFilename As String = Nothing
-                                Do
-                                    newFilename = My.Settings.GdtExchangeDirectory & "\" & My.Settings.ZielPvsId & My.Settings.AgentId & "." & outputFileNumber.ToString("000")
-                                    outputFileNumber += 1
-                                    If outputFileNumber > 999 Then
-                                        outputFileNumber = 0
-                                    End If
-                                Loop While (System.IO.File.Exists(newFilename) = True) And outputFileNumber <> originalOutputFileNumber
-
-                                ' This exception is not caught in this method and leaves the
-                                ' thread procedure.
-                                If originalOutputFileNumber = outputFileNumber Then
-                                    Throw New System.Exception("No more file suffix slots available.")
-                                End If
-                                Dim sb As New System.Text.StringBuilder
-                                sb.Append("Neuer Termin am " & t.DatumZeit & "(" & t.AngelegtAm & ") für " & t.Name & " " & t.Vorname & ", PLZ: " & t.PLZ & IIf(t.Geburtsdatum > Nothing, ", Geb: " & t.Geburtsdatum.ToString("dd.MM.yyyy"), "") & ". ")
-                                ' Every branch writes the file; the match count only changes the
-                                ' log text. WebServiceTermin chooses the target patient.
-                                If t.PatientenNrMatches.Count = 1 Then
-                                    sb.Append("Exakter Patientennummernmatch auf " & t.PatientenNrMatches(0) & ".")
-                                    t.writeGdtOutputFile(newFilename)
-                                ElseIf t.PatientenNrMatches.Count > 1 Then
-                                    sb.Append("Mehrere mögliche Patitennummernmatches: ")
-                                    For i = 0 To t.PatientenNrMatches.Count - 1
-                                        If i > 0 Then
-                                            sb.Append(", ")
+                                Try
+                                    originalOutputFileNumber = outputFileNumber
+                                    Dim newFilename As String = Nothing
+                                    Do
+                                        newFilename = My.Settings.GdtExchangeDirectory & "\" & My.Settings.ZielPvsId & My.Settings.AgentId & "." & outputFileNumber.ToString("000")
+                                        outputFileNumber += 1
+                                        If outputFileNumber > 999 Then
+                                            outputFileNumber = 0
                                         End If
-                                        sb.Append(t.PatientenNrMatches(i))
-                                    Next
-                                    t.writeGdtOutputFile(newFilename)
-                                Else
-                                    sb.Append("Keine Matches auf Patientennumer gefunden.")
-                                    t.writeGdtOutputFile(newFilename)
-                                End If
-                                sb.Append(vbCrLf)
-                                output = sb.ToString()
-                                appendToOutput(output)
+                                    Loop While (System.IO.File.Exists(newFilename) = True) And outputFileNumber <> originalOutputFileNumber
+
+                                    ' Every slot is taken when even the last one tried exists.
+                                    If System.IO.File.Exists(newFilename) Then
+                                        Throw New System.Exception("No more file suffix slots available.")
+                                    End If
+                                    Dim sb As New System.Text.StringBuilder
+                                    sb.Append("Neuer Termin am " & t.DatumZeit & "(" & t.AngelegtAm & ") für " & t.Name & " " & t.Vorname & ", PLZ: " & t.PLZ & IIf(t.Geburtsdatum > Nothing, ", Geb: " & t.Geburtsdatum.ToString("dd.MM.yyyy"), "") & ". ")
+                                    ' Every branch writes the file; the match count only changes the
+                                    ' log text. WebServiceTermin chooses the target patient.
+                                    If t.PatientenNrMatches.Count = 1 Then
+                                        sb.Append("Exakter Patientennummernmatch auf " & t.PatientenNrMatches(0) & ".")
+                                        t.writeGdtOutputFile(newFilename)
+                                    ElseIf t.PatientenNrMatches.Count > 1 Then
+                                        sb.Append("Mehrere mögliche Patitennummernmatches: ")
+                                        For i = 0 To t.PatientenNrMatches.Count - 1
+                                            If i > 0 Then
+                                                sb.Append(", ")
+                                            End If
+                                            sb.Append(t.PatientenNrMatches(i))
+                                        Next
+                                        t.writeGdtOutputFile(newFilename)
+                                    Else
+                                        sb.Append("Keine Matches auf Patientennumer gefunden.")
+                                        t.writeGdtOutputFile(newFilename)
+                                    End If
+                                    sb.Append(vbCrLf)
+                                    output = sb.ToString()
+                                    appendToOutput(output)
+                                Catch ex As Exception
+                                    ' This booking and the ones after it are not written: after the
+                                    ' wait, the next poll fetches them again from this one on.
+                                    My.Settings.LetzteTerminNr = t.TerminNr - 1
+                                    My.Settings.Save()
+                                    reqParams.letzteTerminNr = t.TerminNr - 1
+                                    output = "Es ist ein Fehler aufgetreten: """ & ex.Message & """." & vbCrLf
+                                    appendToOutput(output)
+                                    sleepSeconds = 60
+                                    mainWindow.trayIconError()
+                                    Exit For
+                                End Try
                             Next
                             ' Persisting the next suffix lets numbering continue after a restart.
                             If My.Settings.NextGdtOutputSuffixNumber <> outputFileNumber Then
@@ -336,7 +351,9 @@ Public Class WebServiceClient
                                 My.Settings.Save()
                             End If
 
-                            mainWindow.trayIconNormal()
+                            If sleepSeconds = 0 Then
+                                mainWindow.trayIconNormal()
+                            End If
                         Else
                             output = "Unbekanntes Ergebnis:" & vbCrLf & servResult & vbCrLf
                             appendToOutput(output)

@@ -69,6 +69,37 @@ Public Class ConfigurationTests
     End Sub
 
     <Fact>
+    Public Sub ChangingOnlyTheGdtIdsIsSavedAndRestartsTheActiveSide()
+        ' A stored restart time, so that the picker adds no change of its own.
+        Settings.SyncNeustartDateTime = New Date(2026, 12, 1, 8, 0, 0)
+        Settings.UploadEnabled = True
+        WithMainWindow(Sub(window)
+                           Dim config = OpenConfiguration(window)
+                           config.TlAgentGdtId.Text = "XY"
+                           config.PvsAgentId.Text = "ZW"
+                           config.SpeichernButton.PerformClick()
+                           Assert.Equal(2, Text.RegularExpressions.Regex.Matches(window.DirectoryOutput.Text, "DirectoryWatcher gestartet.").Count)
+                       End Sub)
+        Settings.Reload()
+        Assert.Equal({"XY", "ZW"}, {Settings.AgentId, Settings.ZielPvsId})
+    End Sub
+
+    <Fact>
+    Public Sub CatchAllBeyondTheIntegerRangeIsRefusedAndNothingIsStored()
+        Settings.Systemname = "SYS"
+        WithMainWindow(Sub(window)
+                           Dim config = OpenConfiguration(window)
+                           config.SystemnameBox.Text = "NEU"
+                           ' Digits only, as the key filter lets them through.
+                           config.CatchAllPatientennummer.Text = "99999999999"
+                           WithModal(Sub() config.SpeichernButton.PerformClick(), Sub(box) box.Close())
+                           Assert.False(config.IsDisposed)
+                           config.Close()
+                       End Sub)
+        Assert.Equal("SYS", Settings.Systemname)
+    End Sub
+
+    <Fact>
     Public Sub AbbrechenClosesWithoutStoringTheTextFields()
         Settings.Systemname = "SYS"
         WithMainWindow(Sub(window)

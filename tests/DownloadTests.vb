@@ -114,14 +114,71 @@ Public Class DownloadTests
         Assert.Empty(OutputFiles())
     End Sub
 
-    <Fact>
-    Public Sub UnreachableDatabaseEndsPolling()
-        Settings.IsynetInstanceName = "ISYNET," & FreePort()
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub UnreachableDatabaseEndsPolling(passwordBreaksConnectionString As Boolean)
+        If passwordBreaksConnectionString Then Settings.IsynetPassword = "is;ynet" Else Settings.IsynetInstanceName = "ISYNET," & FreePort()
         WithMainWindow(Sub(window)
                            Assert.True(WaitUntil(Function() window.WebServiceOutput.Text.Contains("Download von Terminen beendet."), 60))
                            Assert.Contains("Isynet-Datenbank kann nicht geöffnet werden", window.WebServiceOutput.Text)
                        End Sub)
         Assert.Empty(OutputFiles())
+    End Sub
+
+    <Fact>
+    Public Sub ReplyWithoutBookingsKeepsTheResumePoint()
+        Settings.LetzteTerminNr = 3
+        Dim port = FreePort()
+        Dim service As New Net.HttpListener()
+        service.Prefixes.Add("http://127.0.0.1:" & port & "/")
+        service.Start()
+        Dim requests As New List(Of String)
+        ' A service that answers every poll with the header line alone.
+        Dim answering As New Threading.Thread(
+            Sub()
+                Dim reply = Text.Encoding.UTF8.GetBytes("<soap:Envelope xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/""><soap:Body>" &
+                    "<receiveNewAppointmentsResponse xmlns=""http://microsoft.com/webservices/""><receiveNewAppointmentsResult>Neue Termine: 0" &
+                    "</receiveNewAppointmentsResult></receiveNewAppointmentsResponse></soap:Body></soap:Envelope>")
+                Try
+                    Do
+                        Dim context = service.GetContext()
+                        SyncLock requests
+                            requests.Add(New StreamReader(context.Request.InputStream).ReadToEnd())
+                        End SyncLock
+                        context.Response.ContentType = "text/xml; charset=utf-8"
+                        context.Response.OutputStream.Write(reply, 0, reply.Length)
+                        context.Response.Close()
+                    Loop
+                Catch ex As Exception
+                    ' The listener was stopped.
+                End Try
+            End Sub) With {.IsBackground = True}
+        answering.Start()
+        Settings("WebServiceBaseUrl") = "http://127.0.0.1:" & port & "/"
+        WithMainWindow(Sub(window)
+                           Assert.True(WaitUntil(Function() requests.Count >= 3), window.WebServiceOutput.Text)
+                       End Sub)
+        service.Stop()
+        Assert.Equal(3L, Settings.LetzteTerminNr)
+        SyncLock requests
+            Assert.Contains("<letzteTerminNr>3</letzteTerminNr>", requests(2))
+        End SyncLock
+    End Sub
+
+    <Fact>
+    Public Sub BookingsThatCannotBeWrittenAreFetchedAgain()
+        File.WriteAllText(bookings, "")
+        WithMainWindow(Sub(window)
+                           Assert.True(WaitUntil(Function() window.WebServiceOutput.Text.Contains("Synchronisation für Terminnummern nach 0.")), window.WebServiceOutput.Text)
+                           ' The exchange directory goes away while the service has no bookings yet.
+                           Directory.Delete(exchange)
+                           File.Copy(RepositoryPath("stubs/bookings.tsv"), bookings, True)
+                           Assert.True(WaitUntil(Function() window.WebServiceOutput.Text.Contains("Wartezeit vor nächstem Versuch: 60 Sekunden."), 30), window.WebServiceOutput.Text)
+                           Assert.Contains("Es ist ein Fehler aufgetreten:", window.WebServiceOutput.Text)
+                       End Sub)
+        Settings.Reload()
+        Assert.Equal(0L, Settings.LetzteTerminNr)
     End Sub
 
     <Fact>

@@ -100,4 +100,17 @@ Public Class UploadTests
         Assert.True(File.Exists(Path.Combine(exchange, "TLGPVS.003")))
     End Sub
 
+    <Fact>
+    Public Sub FileThatCannotBeArchivedIsReportedAndStays()
+        Dim archive = NewTempDirectory()
+        Settings.GdtArchiveDirectory = archive
+        WithMainWindow(Sub(window)
+            ' The archive directory goes away while the program runs.
+            Directory.Delete(archive)
+            Drop("TLGPVS.GDT", Gdt2())
+            Assert.True(WaitUntil(Function() window.DirectoryOutput.Text.Contains("Datei ""TLGPVS.GDT"" kann nicht verschoben werden:")), window.DirectoryOutput.Text)
+        End Sub)
+        Assert.True(File.Exists(Path.Combine(exchange, "TLGPVS.GDT")))
+    End Sub
+
 End Class
