@@ -45,7 +45,7 @@ Public Class ConfigurationWindow
             ' The setting is overwritten here, before saving. The charset check on save then sees
             ' no difference and does not set changed on its own, so this fallback reaches disk
             ' only if another field changed.
-            My.Settings.GdtCharset = Globals.GdtCharsetNames(2)
+            My.Settings.GdtCharset = Globals.GdtCharsetNames(Globals.DefaultGdtCharset)
             index = GdtZeichensatzBox.Items.IndexOf(My.Settings.GdtCharset)
             GdtZeichensatzBox.SelectedItem = GdtZeichensatzBox.Items(index)
         End If
@@ -289,7 +289,7 @@ Public Class ConfigurationWindow
         If LoggingEnabledCheckbox.Checked Then
             Dim logDirectory As String = GDTLogDirectoryText.Text
             If logDirectory Is Nothing OrElse logDirectory.Equals("") Then
-                logDirectory = Environment.ExpandEnvironmentVariables("%USERPROFILE%") & "\GDT-Lorbevik-Logs"
+                logDirectory = Environment.ExpandEnvironmentVariables("%USERPROFILE%") & "\" & Globals.defaultLogDirectoryName
             End If
             If Not Directory.Exists(logDirectory) Then
                 Try

@@ -109,10 +109,10 @@ Public MustInherit Class GDTFile
                 Thread.Sleep(1000)
                 waitCnt = waitCnt + 1
             End Try
-        Loop Until (Not IsNothing(fs)) Or waitCnt = 10
+        Loop Until (Not IsNothing(fs)) Or waitCnt = maxNumberOfLockTries
 
         ' 10 seconds elapsed
-        If waitCnt = 10 Then
+        If waitCnt = maxNumberOfLockTries Then
             ' About ten seconds have passed; the file stays in the directory for a later scan.
             Return Nothing
         End If
