@@ -22,8 +22,7 @@ Public Class GDTFileV3
             If System.Text.RegularExpressions.Regex.IsMatch(charsetText, "^(1|2|3)$") Then
                 charsetEncoding = getEncodingForGdtCharset(Integer.Parse(charsetText))
             Else
-                Dim sError As String = "Unbekannter Zeichensatzcode """ & charsetText & """."
-                Throw New GDTUserException(sError)
+                Throw New GDTUserException("Unbekannter Zeichensatzcode """ & charsetText & """.")
             End If
         Else
             ' Without a 9106 field the configured charset name is used and matched against
@@ -70,29 +69,25 @@ Public Class GDTFileV3
         Dim p1 As String = akt.fieldCode
         Dim p2 As String = akt.contents
         If String.Compare(p1, "8000") <> 0 Then
-            Dim sError As String = "Initial field code is """ & p1 & """ instead of ""8000""."
-            Throw New GDTUserException(sError)
+            Throw New GDTUserException("Initial field code is """ & p1 & """ instead of ""8000"".")
         End If
         ' Only record type 6302 is accepted, unless the ExplicitRequestNotRequired setting is on.
         If String.Compare(p2, "6302") <> 0 And Not My.Settings.ExplicitRequestNotRequired Then
-            Dim sError As String = "Satzart """ & p2 & """ gefunden, nur Satzart 6302 ist implementiert."
-            Throw New GDTUserException(sError)
+            Throw New GDTUserException("Satzart """ & p2 & """ gefunden, nur Satzart 6302 ist implementiert.")
         End If
 
         akt = paramF.getNextRecord()
         p1 = akt.fieldCode
         p2 = akt.contents
         If String.Compare(p1, "8100") <> 0 Then
-            Dim sError As String = "Keine Satzlänge 8100 gefunden."
-            Throw New GDTUserException(sError)
+            Throw New GDTUserException("Keine Satzlänge 8100 gefunden.")
         End If
         Try
             ' The length is only checked to be an integer; its value is not compared with
             ' anything.
-            Dim laenge As Integer = Integer.Parse(p2)
+            Integer.Parse(p2)
         Catch ex As Exception
-            Dim sError As String = "Satzlänge """ & p2 & """ ist keine gültige Angabe."
-            Throw New GDTUserException(sError)
+            Throw New GDTUserException("Satzlänge """ & p2 & """ ist keine gültige Angabe.")
         End Try
 
         GDTObjects = New List(Of GDTObject)
@@ -108,20 +103,17 @@ Public Class GDTFileV3
                     objekttyp = Type.GetType(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Namespace & ".GDT" & p2.ToLower())
                 Catch ex As Exception
                     MsgBox(ex.Message)
-                    Dim sError As String = "Unbekanntes Objekt """ & p2 & """."
-                    Throw New GDTUserException(sError)
+                    Throw New GDTUserException("Unbekanntes Objekt """ & p2 & """.")
                 End Try
                 If objekttyp Is Nothing Then
-                    Dim sError As String = "Unbekanntes Objekt """ & p2 & """."
-                    Throw New GDTUserException(sError)
+                    Throw New GDTUserException("Unbekanntes Objekt """ & p2 & """.")
                 Else
                     ' Every object constructor takes its GDTFileParsingParameters ByRef, so the
                     ' lookup needs the ByRef type.
                     Dim types() As Type = {GetType(GDTFileParsingParameters).MakeByRefType()}
                     Dim cTor = objekttyp.GetConstructor(types)
                     If cTor Is Nothing Then
-                        Dim sError As String = "Internal error, could not find constructor."
-                        Throw New GDTUserException(sError)
+                        Throw New GDTUserException("Internal error, could not find constructor.")
                     Else
                         Try
                             ' The constructor reads the object's fields up to and including its
@@ -140,20 +132,17 @@ Public Class GDTFileV3
                 Try
                     anzahlFelder = Integer.Parse(p2)
                 Catch ex As Exception
-                    Dim sError As String = "Ungültige Feldanzahl """ & p2 & """."
-                    Throw New GDTUserException(sError)
+                    Throw New GDTUserException("Ungültige Feldanzahl """ & p2 & """.")
                 End Try
                 ' A matching 8202 count is the only normal way out of the loop.
                 If anzahlFelder = paramF.getCurrentRowIndex() Then
                     Exit While
                 Else
-                    Dim sError As String = "Vorgegebene Feldzahl " & anzahlFelder & " stimmt nicht mit echter Anzahl " & paramF.getCurrentRowIndex() & " überein."
-                    Throw New GDTUserException(sError)
+                    Throw New GDTUserException("Vorgegebene Feldzahl " & anzahlFelder & " stimmt nicht mit echter Anzahl " & paramF.getCurrentRowIndex() & " überein.")
                 End If
             Else
                 ' At this level only 8200 and 8202 are allowed.
-                Dim sError As String = "Feld " & p1 & " statt neuem Objekt oder Satzende gefunden."
-                Throw New GDTUserException(sError)
+                Throw New GDTUserException("Feld " & p1 & " statt neuem Objekt oder Satzende gefunden.")
             End If
             akt = paramF.getNextRecord()
         End While
@@ -161,8 +150,7 @@ Public Class GDTFileV3
         ' akt is only non-Nothing here after Exit While, so Nothing means the records ran out
         ' before an 8202 field.
         If akt Is Nothing Then
-            Dim sError As String = "Satzendefeld 8202 fehlt am Ende der Datei."
-            Throw New GDTUserException(sError)
+            Throw New GDTUserException("Satzendefeld 8202 fehlt am Ende der Datei.")
         End If
     End Sub
 

@@ -27,8 +27,7 @@ Public MustInherit Class GDTObject
                 If anzahlFelderImObject = endeAnzahlFelder Then
                     Exit Sub
                 Else
-                    Dim sError As String = anzahlFelderImObject & " Felder im Objekt, " & endeAnzahlFelder & " erwartet."
-                    Throw New GDTUserException(sError)
+                    Throw New GDTUserException(anzahlFelderImObject & " Felder im Objekt, " & endeAnzahlFelder & " erwartet.")
                 End If
             End If
 
@@ -40,7 +39,6 @@ Public MustInherit Class GDTObject
         End While
 
         ' Reached only when the records run out before the 8201 field.
-        Dim sErrorLast As String = "Fehlendes Objektende 8201."
-        Throw New GDTUserException(sErrorLast)
+        Throw New GDTUserException("Fehlendes Objektende 8201.")
     End Sub
 End Class

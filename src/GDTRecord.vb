@@ -14,13 +14,11 @@ Public Class GDTRecord
     Private Shared Function readNextChar(ByRef inputStream As StreamReader) As Char
         Dim c As Integer = inputStream.Read()
         If c = -1 Then
-            Dim sError As String = "Unexpected end of file while parsing GTD record."
-            Throw New GDTUserException(sError)
+            Throw New GDTUserException("Unexpected end of file while parsing GTD record.")
         End If
         ' Control characters other than CR and LF are rejected; this includes tab.
         If c < 32 And Not c = 10 And Not c = 13 Then
-            Dim sError As String = "Invalid input char in GDT file."
-            Throw New GDTUserException(sError)
+            Throw New GDTUserException("Invalid input char in GDT file.")
         End If
         Return Convert.ToChar(c)
     End Function
@@ -41,12 +39,10 @@ Public Class GDTRecord
                 If akt = vbLf Then
                     Exit Do
                 Else
-                    Dim sError As String = "No Linefeed following carriage return."
-                    Throw New GDTUserException(sError)
+                    Throw New GDTUserException("No Linefeed following carriage return.")
                 End If
             ElseIf akt = vbLf Then
-                Dim sError As String = "Linefeed without Carriage return."
-                Throw New GDTUserException(sError)
+                Throw New GDTUserException("Linefeed without Carriage return.")
             End If
 
             ' Characters 4 to 7 form the field code; everything after that is the contents.
@@ -60,13 +56,9 @@ Public Class GDTRecord
         ' For example "01380006302" plus CR LF is 13 characters, so the line has to start with
         ' "013".
         If countChars <> tempLaenge Then
-            Dim sError As String = "Invalid line length " & tempLaenge & ", " & countChars & " chars found."
-            Throw New GDTUserException(sError)
+            Throw New GDTUserException("Invalid line length " & tempLaenge & ", " & countChars & " chars found.")
         Else
-            Dim s1 As String = sb1.ToString
-            Dim s2 As String = sb2.ToString
-            Dim tempRecord As New GDTRecord(s1, s2)
-            Return tempRecord
+            Return New GDTRecord(sb1.ToString, sb2.ToString)
         End If
     End Function
 

@@ -22,20 +22,17 @@ Public Class GDTobj_kopfdaten
             ' "3.00" splits into "3" and "00", giving major 3 and minor 0.
             Dim parts() As String = fieldContents.Split(New Char() {"."c})
             If parts.Count <> 2 Then
-                Dim sError As String = "Versionsnummer-Feld 9218 hat falsches Format."
-                Throw New GDTUserException(sError)
+                Throw New GDTUserException("Versionsnummer-Feld 9218 hat falsches Format.")
             End If
             Try
                 GdtMajorVersion = Integer.Parse(parts(0))
                 GdtMinorVersion = Integer.Parse(parts(1))
             Catch ex As Exception
-                Dim sError As String = "Ungültiges Versionsnummernformat."
-                Throw New GDTUserException(sError)
+                Throw New GDTUserException("Ungültiges Versionsnummernformat.")
             End Try
             ' Only the major version is checked; any minor version passes.
             If GdtMajorVersion < 3 Then
-                Dim sError As String = "Versionen vor 3.00 werden nicht unterstützt."
-                Throw New GDTUserException(sError)
+                Throw New GDTUserException("Versionen vor 3.00 werden nicht unterstützt.")
             End If
         ElseIf fieldCode.Equals("8315") Then
             GdtReceiverId = fieldContents
@@ -43,8 +40,7 @@ Public Class GDTobj_kopfdaten
             GdtSenderId = fieldContents
         ElseIf fieldCode.Equals("9106") Then
         Else
-            Dim sError As String = "Feld """ & fieldCode & " nicht gültig im Object Kopfdaten."
-            Throw New GDTUserException(sError)
+            Throw New GDTUserException("Feld """ & fieldCode & " nicht gültig im Object Kopfdaten.")
         End If
     End Sub
 

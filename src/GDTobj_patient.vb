@@ -30,29 +30,25 @@ Public Class GDTobj_patient
         ElseIf fieldCode.Equals("3103") Then
             ' The date is DDMMYYYY, e.g. "01021990" gives 1 February 1990.
             If fieldContents.Length <> 8 Then
-                Dim sError As String = "Geburtsdatum in Patientenobjekt hat ungültige Länge."
-                Throw New GDTUserException(sError)
+                Throw New GDTUserException("Geburtsdatum in Patientenobjekt hat ungültige Länge.")
             End If
             Try
                 ' Impossible dates such as month 13 make DateTime throw, which is reported below
                 ' as an invalid birth date.
                 Geburtsdatum = New DateTime(Integer.Parse(fieldContents.Substring(4, 4)), Integer.Parse(fieldContents.Substring(2, 2)), Integer.Parse(fieldContents.Substring(0, 2)))
             Catch ex As Exception
-                Dim sError As String = "Ungültiges Geburtsdatum """ & fieldContents & """."
-                Throw New GDTUserException(sError)
+                Throw New GDTUserException("Ungültiges Geburtsdatum """ & fieldContents & """.")
             End Try
         ElseIf fieldCode.Equals("3110") Then
             Dim geschlechtWert As Integer = 0
             Try
                 geschlechtWert = Integer.Parse(fieldContents)
             Catch ex As Exception
-                Dim sError As String = "Ungültiges Patientengeschlecht """ & fieldContents & """."
-                Throw New GDTUserException(sError)
+                Throw New GDTUserException("Ungültiges Patientengeschlecht """ & fieldContents & """.")
             End Try
             ' Only 0 to 2 map onto GeschlechtTyp, with 0 meaning unknown.
             If geschlechtWert < 0 Or geschlechtWert > 2 Then
-                Dim sError As String = "Ungültiges Patientengeschlecht """ & fieldContents & """."
-                Throw New GDTUserException(sError)
+                Throw New GDTUserException("Ungültiges Patientengeschlecht """ & fieldContents & """.")
             Else
                 Me.Geschlecht = CType(geschlechtWert, GeschlechtTyp)
             End If
@@ -67,8 +63,7 @@ Public Class GDTobj_patient
         ElseIf fieldCode.Equals("3619") Then
             EMail = fieldContents
         Else
-            Dim sError As String = "Feld " & fieldCode & " nicht gültig im Objekt Patient."
-            Throw New GDTUserException(sError)
+            Throw New GDTUserException("Feld " & fieldCode & " nicht gültig im Objekt Patient.")
         End If
     End Sub
 

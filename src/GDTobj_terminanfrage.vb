@@ -15,8 +15,7 @@ Public Class GDTobj_terminanfrage
         If fieldCode.Equals("4200") Then
             terminAnfrageGefunden = True
         Else
-            Dim sError As String = "Feld """ & fieldCode & " nicht gültig im Object Terminanfrage."
-            Throw New GDTUserException(sError)
+            Throw New GDTUserException("Feld """ & fieldCode & " nicht gültig im Object Terminanfrage.")
         End If
     End Sub
 
