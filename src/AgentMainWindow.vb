@@ -96,8 +96,7 @@ Public Class AgentMainWindow
             ' The start button stays disabled until configurationHasChanged finds valid
             ' parameters.
             DownloadStartButton.Enabled = False
-            Dim errordesc As String = download + vbNewLine
-            appendToWebServiceOutput(errordesc)
+            appendToWebServiceOutput(download + vbNewLine)
         End If
     End Sub
 
@@ -108,8 +107,7 @@ Public Class AgentMainWindow
             serviceClient = Nothing
             DownloadStartButton.Enabled = True
             DownloadStopButton.Enabled = False
-            Dim stoppedDesc As String = "Download von Terminen beendet." + vbNewLine
-            appendToWebServiceOutput(stoppedDesc)
+            appendToWebServiceOutput("Download von Terminen beendet." + vbNewLine)
         End If
     End Sub
 
@@ -141,8 +139,7 @@ Public Class AgentMainWindow
             ' The start button stays disabled until configurationHasChanged finds valid
             ' parameters.
             UploadStartButton.Enabled = False
-            Dim errordesc As String = upload + vbNewLine
-            appendToDirectoryOutput(errordesc)
+            appendToDirectoryOutput(upload + vbNewLine)
         End If
 
     End Sub
@@ -153,8 +150,7 @@ Public Class AgentMainWindow
             ' one starts.
             watcher.signalHandle.Set()
             watcher = Nothing
-            Dim stoppedDesc As String = "Auswertung von PVS-Dateien beendet." + vbNewLine
-            appendToDirectoryOutput(stoppedDesc)
+            appendToDirectoryOutput("Auswertung von PVS-Dateien beendet." + vbNewLine)
             UploadStartButton.Enabled = True
             UploadStopButton.Enabled = False
         End If
@@ -204,24 +200,20 @@ Public Class AgentMainWindow
             If download Is Nothing Then
                 startDownload()
             Else
-                Dim errordesc As String = download + vbNewLine
-                appendToWebServiceOutput(errordesc)
+                appendToWebServiceOutput(download + vbNewLine)
             End If
         Else
-            Dim enableOutput As String = "Termin-Download deaktiviert, wird nicht gestartet." + vbNewLine
-            appendToWebServiceOutput(enableOutput)
+            appendToWebServiceOutput("Termin-Download deaktiviert, wird nicht gestartet." + vbNewLine)
         End If
 
         If My.Settings.UploadEnabled Then
             If upload Is Nothing Then
                 startUpload()
             Else
-                Dim errordesc = upload + vbNewLine
-                appendToDirectoryOutput(errordesc)
+                appendToDirectoryOutput(upload + vbNewLine)
             End If
         Else
-            Dim enableOutput As String = "PVS-Auswertung deaktiviert, wird nicht gestartet." + vbNewLine
-            appendToDirectoryOutput(enableOutput)
+            appendToDirectoryOutput("PVS-Auswertung deaktiviert, wird nicht gestartet." + vbNewLine)
         End If
 
         ' Hiding happens after both services are started, so starting minimized does not delay
@@ -310,7 +302,7 @@ Public Class AgentMainWindow
 
     Private Sub sizeChangedHandler(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.SizeChanged
         ' Minimizing hides the window, leaving only the tray icon to restore it.
-        visible = WindowState <> FormWindowState.Minimized
+        Visible = WindowState <> FormWindowState.Minimized
     End Sub
 
     Protected Sub StartWebService_Click(sender As Object, e As EventArgs) Handles DownloadStartButton.Click
