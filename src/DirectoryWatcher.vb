@@ -36,7 +36,6 @@ Public Class DirectoryWatcher
             Return
         End If
         Me.mainWindow.Invoke(mainWindow.directoryDelegate, output)
-        Return
     End Sub
 
     Public Sub New(ByRef mainWindow As AgentMainWindow)
@@ -85,7 +84,6 @@ Public Class DirectoryWatcher
 
         fileWatcher.EnableRaisingEvents = False
 
-        Return
     End Sub
 
     ' Evaluate all files in GDT exchange directory, oldest first. Checks
@@ -218,8 +216,6 @@ Public Class DirectoryWatcher
 
         Next
 
-        Return
-
     End Sub
 
     ' Check if the given filename matches an incoming GDT file.
@@ -261,7 +257,6 @@ Public Class DirectoryWatcher
         ' Rescans everything rather than only e.FullPath, so earlier leftover files are retried
         ' too.
         Me.evaluateFileInGdtExchangeDirectory()
-        Return
     End Sub
 
 End Class

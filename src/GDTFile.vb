@@ -38,13 +38,11 @@ Public MustInherit Class GDTFile
     ' Constructor to read GDT data from given FileStream
     Public Sub New(ByRef fs As FileStream, defaultEncodingCharsetName As String)
         ' Reads nothing; parsing is left to the subclass constructor.
-        Return
     End Sub
 
     ' Constructor for writing GDT to new file
     Public Sub New(outputFileName As String)
         Me.outputFileName = outputFileName
-        Return
     End Sub
 
     ' Tries to read single field with given fieldCodeToFind from
@@ -93,7 +91,7 @@ Public MustInherit Class GDTFile
         Dim fs As FileStream = Nothing
         Dim waitCnt As Integer = 0
         Dim gdtFileClassType As Type
-        Dim contructorInfos As ConstructorInfo
+        Dim gdtFileConstructor As ConstructorInfo
         Dim constructorArgumentsTypes As Type()
         Dim versionOfThisGdtFile As Integer
         Dim versionString As String
@@ -172,9 +170,9 @@ Public MustInherit Class GDTFile
             constructorArgumentsTypes = {GetType(FileStream).MakeByRefType, GetType(String)}
             ' The lookup asks for a ByRef FileStream, so a subclass constructor taking the stream
             ' ByVal would not be found.
-            contructorInfos = gdtFileClassType.GetConstructor(constructorArgumentsTypes)
+            gdtFileConstructor = gdtFileClassType.GetConstructor(constructorArgumentsTypes)
 
-            If contructorInfos Is Nothing Then
+            If gdtFileConstructor Is Nothing Then
                 errorMessage = "Internal error, could not find constructor."
                 Throw New GDTUserException(errorMessage)
             End If
@@ -183,7 +181,7 @@ Public MustInherit Class GDTFile
             Try
                 ' The configured charset is only the default for files that do not declare their own
                 ' charset.
-                Return contructorInfos.Invoke(New Object() {fs, My.Settings.GdtCharset})
+                Return gdtFileConstructor.Invoke(New Object() {fs, My.Settings.GdtCharset})
             Catch e As TargetInvocationException
                 ' Unwrapping lets a GDTUserException from the subclass constructor reach
                 ' evaluateGdtFile's handler.

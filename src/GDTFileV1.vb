@@ -20,7 +20,6 @@ Public Class GDTFileV1
         Me.GDTrecords = GDTrecords
         ' Writing uses the configured charset, not one read from a file.
         Me.encodingToUse = Globals.getEncodingForGdtCharsetName(My.Settings.GdtCharset)
-        Return
     End Sub
 
     ' Constructor to read GDT data from given FileStream
@@ -319,7 +318,6 @@ Public Class GDTFileV1
         outStreamWriter.Close()
         outFstream.Close()
 
-        Return
     End Sub
 
 End Class
