@@ -66,47 +66,47 @@ Public Class GDTFileV3
 
         Dim paramF As New GDTFileParsingParameters(gdtRecordListe, charsetEncoding)
         Dim akt As GDTRecord = paramF.getNextRecord()
-        Dim p1 As String = akt.fieldCode
-        Dim p2 As String = akt.contents
-        If String.Compare(p1, "8000") <> 0 Then
-            Throw New GDTUserException("Initial field code is """ & p1 & """ instead of ""8000"".")
+        Dim fieldCode As String = akt.fieldCode
+        Dim fieldContents As String = akt.contents
+        If String.Compare(fieldCode, "8000") <> 0 Then
+            Throw New GDTUserException("Initial field code is """ & fieldCode & """ instead of ""8000"".")
         End If
         ' Only record type 6302 is accepted, unless the ExplicitRequestNotRequired setting is on.
-        If String.Compare(p2, "6302") <> 0 And Not My.Settings.ExplicitRequestNotRequired Then
-            Throw New GDTUserException("Satzart """ & p2 & """ gefunden, nur Satzart 6302 ist implementiert.")
+        If String.Compare(fieldContents, "6302") <> 0 And Not My.Settings.ExplicitRequestNotRequired Then
+            Throw New GDTUserException("Satzart """ & fieldContents & """ gefunden, nur Satzart 6302 ist implementiert.")
         End If
 
         akt = paramF.getNextRecord()
-        p1 = akt.fieldCode
-        p2 = akt.contents
-        If String.Compare(p1, "8100") <> 0 Then
+        fieldCode = akt.fieldCode
+        fieldContents = akt.contents
+        If String.Compare(fieldCode, "8100") <> 0 Then
             Throw New GDTUserException("Keine Satzlänge 8100 gefunden.")
         End If
         Try
             ' The length is only checked to be an integer; its value is not compared with
             ' anything.
-            Integer.Parse(p2)
+            Integer.Parse(fieldContents)
         Catch ex As Exception
-            Throw New GDTUserException("Satzlänge """ & p2 & """ ist keine gültige Angabe.")
+            Throw New GDTUserException("Satzlänge """ & fieldContents & """ ist keine gültige Angabe.")
         End Try
 
         GDTObjects = New List(Of GDTObject)
         akt = paramF.getNextRecord()
         While akt IsNot Nothing
-            p1 = akt.fieldCode
-            p2 = akt.contents
-            If p1.Equals("8200") Then
+            fieldCode = akt.fieldCode
+            fieldContents = akt.contents
+            If fieldCode.Equals("8200") Then
                 Dim objekttyp As Type
                 Try
                     ' The type name is built from the field contents, e.g. "Obj_Patient" gives
                     ' CaltaRio.GDTobj_patient.
-                    objekttyp = Type.GetType(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Namespace & ".GDT" & p2.ToLower())
+                    objekttyp = Type.GetType(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Namespace & ".GDT" & fieldContents.ToLower())
                 Catch ex As Exception
                     MsgBox(ex.Message)
-                    Throw New GDTUserException("Unbekanntes Objekt """ & p2 & """.")
+                    Throw New GDTUserException("Unbekanntes Objekt """ & fieldContents & """.")
                 End Try
                 If objekttyp Is Nothing Then
-                    Throw New GDTUserException("Unbekanntes Objekt """ & p2 & """.")
+                    Throw New GDTUserException("Unbekanntes Objekt """ & fieldContents & """.")
                 Else
                     ' Every object constructor takes its GDTFileParsingParameters ByRef, so the
                     ' lookup needs the ByRef type.
@@ -127,12 +127,12 @@ Public Class GDTFileV3
                         End Try
                     End If
                 End If
-            ElseIf p1.Equals("8202") Then
+            ElseIf fieldCode.Equals("8202") Then
                 Dim anzahlFelder As Integer = 0
                 Try
-                    anzahlFelder = Integer.Parse(p2)
+                    anzahlFelder = Integer.Parse(fieldContents)
                 Catch ex As Exception
-                    Throw New GDTUserException("Ungültige Feldanzahl """ & p2 & """.")
+                    Throw New GDTUserException("Ungültige Feldanzahl """ & fieldContents & """.")
                 End Try
                 ' A matching 8202 count is the only normal way out of the loop.
                 If anzahlFelder = paramF.getCurrentRowIndex() Then
@@ -142,7 +142,7 @@ Public Class GDTFileV3
                 End If
             Else
                 ' At this level only 8200 and 8202 are allowed.
-                Throw New GDTUserException("Feld " & p1 & " statt neuem Objekt oder Satzende gefunden.")
+                Throw New GDTUserException("Feld " & fieldCode & " statt neuem Objekt oder Satzende gefunden.")
             End If
             akt = paramF.getNextRecord()
         End While

@@ -16,14 +16,14 @@ Public MustInherit Class GDTObject
         Dim akt As GDTRecord = Nothing
 
         akt = parseParameters.getNextRecord
-        Dim p1, p2 As String
+        Dim fieldCode, fieldContents As String
         While akt IsNot Nothing
-            p1 = akt.fieldCode
-            p2 = akt.contents
+            fieldCode = akt.fieldCode
+            fieldContents = akt.contents
             anzahlFelderImObject += 1
 
-            If p1.Equals("8201") Then
-                Dim endeAnzahlFelder As Integer = Integer.Parse(p2)
+            If fieldCode.Equals("8201") Then
+                Dim endeAnzahlFelder As Integer = Integer.Parse(fieldContents)
                 If anzahlFelderImObject = endeAnzahlFelder Then
                     Exit Sub
                 Else
@@ -33,7 +33,7 @@ Public MustInherit Class GDTObject
 
             ' This runs inside MyBase.New. VB runs subclass field initializers only after that
             ' call, so an initializer on a parsed field would overwrite the parsed value.
-            parseInputRecord(p1, p2, parseParameters.getCurrentEncoding())
+            parseInputRecord(fieldCode, fieldContents, parseParameters.getCurrentEncoding())
 
             akt = parseParameters.getNextRecord
         End While

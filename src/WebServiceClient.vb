@@ -137,13 +137,13 @@ Public Class WebServiceClient
 
             ' An empty WebProxy has no address, so requests go direct and the system proxy is
             ' bypassed.
-            Dim testservice As New de.lorbevik.www.GDTService With {
+            Dim bookingService As New de.lorbevik.www.GDTService With {
                 .Proxy = New System.Net.WebProxy(),
                 .Url = webServiceUrl,
                 .Timeout = 600000
             }
 
-            testservice.GDTRequestParametersValue = reqParams
+            bookingService.GDTRequestParametersValue = reqParams
 
             If My.Settings.SyncNeustartEnabled Then
                 output = "Synchronisationsneustart ab """ & My.Settings.SyncNeustartDateTime & """." & vbCrLf
@@ -160,7 +160,7 @@ Public Class WebServiceClient
                 Dim servResult As String = Nothing
 
                 Try
-                    servResult = testservice.receiveNewAppointments(My.Application.Info.Version.ToString())
+                    servResult = bookingService.receiveNewAppointments(My.Application.Info.Version.ToString())
                 Catch exp As Exception
                     ' Web service exceptions often wrap the real cause, so its message is
                     ' preferred.
