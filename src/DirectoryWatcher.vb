@@ -39,17 +39,14 @@ Public Class DirectoryWatcher
     End Sub
 
     Public Sub New(ByRef mainWindow As AgentMainWindow)
-        Dim output As String
         Dim patternString As String
 
         ' Save reference to application's main window
         Me.mainWindow = mainWindow
 
-        output = "DirectoryWatcher gestartet." + vbCrLf
-        appendToOutput(output)
+        appendToOutput("DirectoryWatcher gestartet." + vbCrLf)
 
-        output = "Verzeichnisname: """ + My.Settings.GdtExchangeDirectory + """." + vbCrLf
-        appendToOutput(output)
+        appendToOutput("Verzeichnisname: """ + My.Settings.GdtExchangeDirectory + """." + vbCrLf)
 
         ' Construct regular expression for incoming GDT files
 
@@ -102,7 +99,6 @@ Public Class DirectoryWatcher
         ' listed as well and are tested against the pattern like files.
         Dim sortedFileSystemInfos As IOrderedEnumerable(Of FileSystemInfo) = fileSystemInfos.OrderBy(Function(f) f.CreationTime)
         Dim item As FileSystemInfo
-        Dim output As String
         Dim backupFilenameTemplate As String
         Dim backupFileName As String
         Dim backupFileNameSuffix As Integer
@@ -179,8 +175,7 @@ Public Class DirectoryWatcher
                             backupFileName = backupFilenameTemplate + "_" + backupFileNameSuffix.ToString() + item.Extension
                             backupFileNameSuffix += 1
                         End While
-                        output = "Datei """ + item.Name + " wurde erfolgreich bearbeitet und wird nach """ + backupFileName + """ verschoben." + vbCrLf
-                        appendToOutput(output)
+                        appendToOutput("Datei """ + item.Name + " wurde erfolgreich bearbeitet und wird nach """ + backupFileName + """ verschoben." + vbCrLf)
                         File.Move(item.FullName, backupFileName)
                     Catch e As UnauthorizedAccessException
                         ' We cannot write to archive directory, at least delete the original file
@@ -188,27 +183,23 @@ Public Class DirectoryWatcher
                         ' MsgBox blocks this thread until it is closed, holding back the remaining
                         ' files of this scan.
                         MsgBox(str)
-                        output = str + vbCrLf
-                        appendToOutput(output)
+                        appendToOutput(str + vbCrLf)
                         ' Removing the file keeps the next scan from opening the booking page a
                         ' second time.
                         File.Delete(item.FullName)
                     Catch e As IOException
                         ' The archive directory is gone or the file is held open elsewhere: the file
                         ' stays, and a later scan takes it again.
-                        output = "Datei """ + item.Name + """ kann nicht verschoben werden: " + e.Message + vbCrLf
-                        appendToOutput(output)
+                        appendToOutput("Datei """ + item.Name + """ kann nicht verschoben werden: " + e.Message + vbCrLf)
                     End Try
                 Else
-                    output = "Datei """ + item.Name + " wurde erfolgreich bearbeitet und wird gelöscht." + vbCrLf
-                    appendToOutput(output)
+                    appendToOutput("Datei """ + item.Name + " wurde erfolgreich bearbeitet und wird gelöscht." + vbCrLf)
                     ' Without an archive directory a parsed file is always deleted, for the same
                     ' reason.
                     Try
                         File.Delete(item.FullName)
                     Catch e As IOException
-                        output = "Datei """ + item.Name + """ kann nicht gelöscht werden: " + e.Message + vbCrLf
-                        appendToOutput(output)
+                        appendToOutput("Datei """ + item.Name + """ kann nicht gelöscht werden: " + e.Message + vbCrLf)
                     End Try
                 End If
 
@@ -225,8 +216,6 @@ Public Class DirectoryWatcher
     ' fails, we output the reason. Nothing is returned in all cases
     ' where no GDTFile object could be created.
     Private Function evaluateGdtFile(ByRef filename As FileSystemInfo) As GDTFile
-        Dim output As String
-
         ' Match filename against incoming pattern
         If Me.incomingPattern.Match(filename.FullName).Success Then
 
@@ -238,8 +227,7 @@ Public Class DirectoryWatcher
             Try
                 parsedGdtFile = GDTFile.parseFromFile(filename)
             Catch e As GDTUserException
-                output = e.Message + vbCrLf
-                appendToOutput(output)
+                appendToOutput(e.Message + vbCrLf)
             End Try
 
             ' Nothing here also means the file stayed locked for the whole wait in parseFromFile.

@@ -95,7 +95,6 @@ Public MustInherit Class GDTFile
         Dim constructorArgumentsTypes As Type()
         Dim versionOfThisGdtFile As Integer
         Dim versionString As String
-        Dim errorMessage As String
 
         ' Open file stream. Wait at most 10 seconds for file write locks to vanish.
         Do
@@ -145,8 +144,7 @@ Public MustInherit Class GDTFile
                 End If
 
                 If versionOfThisGdtFile < 1 Or versionOfThisGdtFile > 3 Then
-                    errorMessage = "Unsupported GDT file version " + CStr(versionOfThisGdtFile) + "."
-                    Throw New GDTUserException(errorMessage)
+                    Throw New GDTUserException("Unsupported GDT file version " + CStr(versionOfThisGdtFile) + ".")
                 End If
 
                 ' Use reflection to select and parse this file by calling
@@ -155,15 +153,13 @@ Public MustInherit Class GDTFile
                     gdtFileClassType = Type.GetType(MethodBase.GetCurrentMethod.DeclaringType.Namespace + ".GDTFileV" + CStr(versionOfThisGdtFile))
                 Catch e As Exception
                     MsgBox(e.Message)
-                    errorMessage = "Klasse GDTFileV" + CStr(versionOfThisGdtFile) + " nicht gefunden."
-                    Throw New GDTUserException(errorMessage)
+                    Throw New GDTUserException("Klasse GDTFileV" + CStr(versionOfThisGdtFile) + " nicht gefunden.")
                 End Try
 
             End If
 
             If gdtFileClassType Is Nothing Then
-                errorMessage = "Typ für Datei " + filename.Name + " nicht gefunden."
-                Throw New GDTUserException(errorMessage)
+                Throw New GDTUserException("Typ für Datei " + filename.Name + " nicht gefunden.")
             End If
 
             ' Prepare constructor call
@@ -173,8 +169,7 @@ Public MustInherit Class GDTFile
             gdtFileConstructor = gdtFileClassType.GetConstructor(constructorArgumentsTypes)
 
             If gdtFileConstructor Is Nothing Then
-                errorMessage = "Internal error, could not find constructor."
-                Throw New GDTUserException(errorMessage)
+                Throw New GDTUserException("Internal error, could not find constructor.")
             End If
 
             ' Create object

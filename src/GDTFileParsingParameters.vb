@@ -8,15 +8,12 @@ Public Class GDTFileParsingParameters
     Private currentEncoding As Text.Encoding = Nothing
 
     Public Sub New(ByRef inputRecords As List(Of GDTRecord), enc As Text.Encoding)
-        Dim output As String
-
         Me.inputRecords = inputRecords
         Me.rowIndex = 0
         Me.currentEncoding = enc
 
         If inputRecords.Count < 3 Then
-            output = "GDT-Datei hat zu wenig Zeilen."
-            Throw New GDTUserException(output)
+            Throw New GDTUserException("GDT-Datei hat zu wenig Zeilen.")
         End If
 
     End Sub

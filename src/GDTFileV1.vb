@@ -31,7 +31,6 @@ Public Class GDTFileV1
         Dim charsetCode As String
         Dim stringReader As StreamReader
         Dim parsedRecords As List(Of GDTRecord)
-        Dim output As String
 
         ' Read GDT character set from file
         fs.Position = 0
@@ -42,8 +41,7 @@ Public Class GDTFileV1
             If Regex.IsMatch(charsetCode, "^(1|2|3)$") Then
                 encodingToUse = Globals.getEncodingForGdtCharset(Integer.Parse(charsetCode))
             Else
-                output = "Unbekannter Zeichensatzcode """ + charsetCode + """."
-                Throw New GDTUserException(output)
+                Throw New GDTUserException("Unbekannter Zeichensatzcode """ + charsetCode + """.")
             End If
         Else
             ' Use character set name from application configuration
@@ -89,14 +87,12 @@ Public Class GDTFileV1
 
         ' The first record must carry field code 8000 (Satzart).
         If String.Compare(fieldCode1, "8000") <> 0 Then
-            output = "Initial field code is """ + fieldCode1 + """ instead of ""8000""."
-            Throw New GDTUserException(output)
+            Throw New GDTUserException("Initial field code is """ + fieldCode1 + """ instead of ""8000"".")
         End If
 
         ' Satzart 6302 is required unless ExplicitRequestNotRequired is set.
         If String.Compare(contents1, "6302") <> 0 And Not My.Settings.ExplicitRequestNotRequired Then
-            output = "Satzart """ + contents1 + """ gefunden, nur Satzart 6302 ist implementiert."
-            Throw New GDTUserException(output)
+            Throw New GDTUserException("Satzart """ + contents1 + """ gefunden, nur Satzart 6302 ist implementiert.")
         End If
 
         record1 = params.getNextRecord()
@@ -104,8 +100,7 @@ Public Class GDTFileV1
         contents1 = record1.contents
 
         If String.Compare(fieldCode1, "8100") <> 0 Then
-            output = "Keine Satzlänge 8100 gefunden."
-            Throw New GDTUserException(output)
+            Throw New GDTUserException("Keine Satzlänge 8100 gefunden.")
         End If
 
         Try
@@ -113,8 +108,7 @@ Public Class GDTFileV1
             ' size.
             Integer.Parse(contents1)
         Catch e As Exception
-            output = "Satzlänge """ + contents1 + """ ist keine gültige Angabe."
-            Throw New GDTUserException(output)
+            Throw New GDTUserException("Satzlänge """ + contents1 + """ ist keine gültige Angabe.")
         End Try
 
         ' Add all other GDT file records

@@ -42,27 +42,22 @@ Public Class WebServiceClient
     ''' Only the end of the method calls it.
     ''' </summary>
     Public Sub ServiceClientThreadProc()
-        Dim output As String
         If String.IsNullOrEmpty(My.Settings.Systemname) Then
-            output = "Keine Mandantennummer gesetzt. Bitte Einstellungen korrigieren."
-            appendToOutput(output)
+            appendToOutput("Keine Mandantennummer gesetzt. Bitte Einstellungen korrigieren.")
             Exit Sub
         End If
 
         If String.IsNullOrEmpty(My.Settings.Loginname) Then
-            output = "Kein Loginname gesetzt. Bitte Einstellungen korrigieren."
-            appendToOutput(output)
+            appendToOutput("Kein Loginname gesetzt. Bitte Einstellungen korrigieren.")
             Exit Sub
         End If
 
         If String.IsNullOrEmpty(My.Settings.Password) Then
-            output = "Kein Passwort gesetzt. Bitte Einstellungen korrigieren."
-            appendToOutput(output)
+            appendToOutput("Kein Passwort gesetzt. Bitte Einstellungen korrigieren.")
             Exit Sub
         End If
 
-        output = "WebService-Client gestartet." & vbCrLf
-        appendToOutput(output)
+        appendToOutput("WebService-Client gestartet." & vbCrLf)
 
         ' No database is named, so the queries run in the login's default database.
         Dim connstr As String = "Server=" & My.Settings.IsynetServerName & "\" & My.Settings.IsynetInstanceName & ";User ID=" & My.Settings.IsynetUsername & ";Password=" & My.Settings.IsynetPassword
@@ -81,8 +76,7 @@ Public Class WebServiceClient
             rdr.Read()
             pingOK = True
         Catch ex As Exception
-            output = "Isynet-Datenbank kann nicht geöffnet werden: """ & ex.Message & """." & vbCrLf
-            appendToOutput(output)
+            appendToOutput("Isynet-Datenbank kann nicht geöffnet werden: """ & ex.Message & """." & vbCrLf)
         Finally
             If Not rdr Is Nothing Then
                 rdr.Close()
@@ -146,11 +140,9 @@ Public Class WebServiceClient
             bookingService.GDTRequestParametersValue = reqParams
 
             If My.Settings.SyncNeustartEnabled Then
-                output = "Synchronisationsneustart ab """ & My.Settings.SyncNeustartDateTime & """." & vbCrLf
-                appendToOutput(output)
+                appendToOutput("Synchronisationsneustart ab """ & My.Settings.SyncNeustartDateTime & """." & vbCrLf)
             Else
-                output = "Synchronisation für Terminnummern nach " & My.Settings.LetzteTerminNr & "." & vbCrLf
-                appendToOutput(output)
+                appendToOutput("Synchronisation für Terminnummern nach " & My.Settings.LetzteTerminNr & "." & vbCrLf)
             End If
 
             ' sleepSeconds stays 0 after "Timeout" and after new bookings, so the next request
@@ -165,11 +157,9 @@ Public Class WebServiceClient
                     ' Web service exceptions often wrap the real cause, so its message is
                     ' preferred.
                     If Not exp.InnerException Is Nothing Then
-                        output = "Es ist ein Fehler aufgetreten: """ & exp.InnerException.Message & """." & vbCrLf
-                        appendToOutput(output)
+                        appendToOutput("Es ist ein Fehler aufgetreten: """ & exp.InnerException.Message & """." & vbCrLf)
                     Else
-                        output = "Es ist ein Fehler aufgetreten: """ & exp.Message & """." & vbCrLf
-                        appendToOutput(output)
+                        appendToOutput("Es ist ein Fehler aufgetreten: """ & exp.Message & """." & vbCrLf)
                     End If
                     sleepSeconds = 60
                     mainWindow.trayIconError()
@@ -185,21 +175,18 @@ Public Class WebServiceClient
                     If (String.Compare(servResult, "Timeout") = 0) Then
                         mainWindow.trayIconNormal()
                     ElseIf (servResult.StartsWith("Fehler:")) Then
-                        output = servResult & vbCrLf
-                        appendToOutput(output)
+                        appendToOutput(servResult & vbCrLf)
                         sleepSeconds = 60
                         mainWindow.trayIconError()
                     ElseIf (String.Compare(servResult, "Exception occurred") = 0) Then
-                        output = servResult & vbCrLf
-                        appendToOutput(output)
+                        appendToOutput(servResult & vbCrLf)
                         sleepSeconds = 60
                         mainWindow.trayIconError()
                     Else
                         ' Wrong credentials end polling for good. Retrying cannot succeed until
                         ' the settings change.
                         If (String.Compare(servResult, "Anmeldeinformationen sind nicht korrekt.") = 0) Then
-                            output = servResult & vbCrLf
-                            appendToOutput(output)
+                            appendToOutput(servResult & vbCrLf)
                             mainWindow.trayIconError()
                             Exit While
                         ElseIf (servResult.Length >= 12 AndAlso String.Compare(servResult.Substring(0, 12), "Neue Termine") = 0) Then
@@ -275,8 +262,7 @@ Public Class WebServiceClient
                                 Next
 
                             Catch ex As Exception
-                                output = ex.Message & vbCrLf
-                                appendToOutput(output)
+                                appendToOutput(ex.Message & vbCrLf)
                                 MsgBox(ex.Message)
                                 mainWindow.trayIconError()
                             Finally
@@ -330,16 +316,14 @@ Public Class WebServiceClient
                                         t.writeGdtOutputFile(newFilename)
                                     End If
                                     sb.Append(vbCrLf)
-                                    output = sb.ToString()
-                                    appendToOutput(output)
+                                    appendToOutput(sb.ToString())
                                 Catch ex As Exception
                                     ' This booking and the ones after it are not written: after the
                                     ' wait, the next poll fetches them again from this one on.
                                     My.Settings.LetzteTerminNr = t.TerminNr - 1
                                     My.Settings.Save()
                                     reqParams.letzteTerminNr = t.TerminNr - 1
-                                    output = "Es ist ein Fehler aufgetreten: """ & ex.Message & """." & vbCrLf
-                                    appendToOutput(output)
+                                    appendToOutput("Es ist ein Fehler aufgetreten: """ & ex.Message & """." & vbCrLf)
                                     sleepSeconds = 60
                                     mainWindow.trayIconError()
                                     Exit For
@@ -355,8 +339,7 @@ Public Class WebServiceClient
                                 mainWindow.trayIconNormal()
                             End If
                         Else
-                            output = "Unbekanntes Ergebnis:" & vbCrLf & servResult & vbCrLf
-                            appendToOutput(output)
+                            appendToOutput("Unbekanntes Ergebnis:" & vbCrLf & servResult & vbCrLf)
                             sleepSeconds = 60
                             mainWindow.trayIconError()
                         End If
@@ -365,8 +348,7 @@ Public Class WebServiceClient
 
                 ' Shutdown cannot interrupt this sleep.
                 If sleepSeconds > 0 Then
-                    output = "Wartezeit vor nächstem Versuch: " & sleepSeconds & " Sekunden." & vbCrLf
-                    appendToOutput(output)
+                    appendToOutput("Wartezeit vor nächstem Versuch: " & sleepSeconds & " Sekunden." & vbCrLf)
                     Threading.Thread.Sleep(sleepSeconds * 1000)
                 End If
             End While
