@@ -203,9 +203,8 @@ Public Class ConfigurationWindow
     End Sub
 
     Protected Sub CatchAllPatientennummer_KeyPress(sender As Object, e As KeyPressEventArgs) Handles CatchAllPatientennummer.KeyPress
-        ' Only digits and backspace (ChrW(8)) are accepted from typing. All other keys are
-        ' swallowed.
-        e.Handled = Not (Char.IsDigit(e.KeyChar) Or e.KeyChar = ChrW(8))
+        ' Only digits and backspace are accepted from typing. All other keys are swallowed.
+        e.Handled = Not (Char.IsDigit(e.KeyChar) Or e.KeyChar = ControlChars.Back)
     End Sub
 
     Protected Sub AbbrechenButton_Click(sender As Object, e As EventArgs) Handles AbbrechenButton.Click
